@@ -1,0 +1,14 @@
+Imports System.Drawing.Design
+Imports System.Windows.Forms.Design
+
+Namespace Enums
+''' <summary>
+''' All is 0; the three specific data kinds follow as 1 to 3.
+''' </summary>
+Public Enum lbeShopDataType As Byte
+    All
+    StoredValue
+    StoredScore
+    StoredMsg
+End Enum
+End Namespace

@@ -1,0 +1,13 @@
+Imports System.Drawing.Design
+Imports System.Windows.Forms.Design
+
+Namespace Products
+''' <summary>
+''' ShowSalesPrice is 0; ShopInventoryQty is 2, by position.
+''' </summary>
+Public Enum lbeTextDisplayMode As Byte
+    ShowSalesPrice
+    ShowPurchasePrice
+    ShopInventoryQty '店面库存
+End Enum
+End Namespace

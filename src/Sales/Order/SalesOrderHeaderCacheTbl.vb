@@ -1,0 +1,5 @@
+Imports VIPCardLibrary.Enums
+
+Namespace Sales.Order
+
+End Namespace

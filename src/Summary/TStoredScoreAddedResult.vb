@@ -1,0 +1,30 @@
+Namespace Summary
+Public Class TStoredScoreAddedResult
+    Inherits TChildResultBase
+
+    Sub New(ByVal oParentEnquiry As lbDataAccessHelper.lbnDataAccess.IEnquiryNavigate, _
+            ByVal dResult As Double)
+        MyBase.New(oParentEnquiry, dResult)
+    End Sub 'New
+
+    Overrides Function GetChildEnquiry() As lbDataAccessHelper.lbnDataAccess.IEnquiryNavigate
+        Dim oEnq As Sales.Order.CMemberStoredValHistoryEnquiry
+        ' Alias "a" lets the parent's a.* where segment apply to the history table.
+        Dim oTbl As New Sales.CMemberStoredValHistoryTblEx(Me.App)
+        oTbl.TableAlias = "a"
+        oEnq = New Sales.Order.CMemberStoredValHistoryEnquiry(oTbl)
+        ' The figure comes in through the constructor. The drill-down lists history rows under the
+        ' parent filter only.
+        oEnq.UserFilterWhere = Me.ParentEnquiry.GetWhereSegment
+        GetChildEnquiry = oEnq
+    End Function 'GetChildEnquiry
+
+    Overrides Function GetName() As String
+        GetName = "StoredScoreAdded"
+    End Function 'GetName
+
+    Overrides Function GetText() As String
+        GetText = "累计产生积分"
+    End Function 'GetText
+End Class 'TStoredScoreAddedResult
+End Namespace

@@ -1,0 +1,12 @@
+Namespace Sys
+''' <summary>
+''' Position equals the multiple: 一倍列宽 is 1 through 四倍列宽 at 4.
+''' </summary>
+Public Enum lbeEditorWidthMode As Byte
+    自定义宽度
+    一倍列宽
+    二倍列宽
+    三倍列宽
+    四倍列宽
+End Enum
+End Namespace
