@@ -110,6 +110,7 @@ Public NotInheritable Class frmCommProgressBar
             Handles BackgroundWorker1.RunWorkerCompleted
         ' Runs when the task ends, whether it finished, threw or was cancelled.
         Pb.Value = Pb.Maximum
+        Me.Close()
     End Sub
 
 #End Region
