@@ -10,5 +10,6 @@ Public Enum lbeDBObjType As Byte
     View
     Proc
     SqlCmds
+    StoreProcedure = Proc : SqlCommand = SqlCmds
 End Enum
 End Namespace

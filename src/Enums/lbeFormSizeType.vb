@@ -10,5 +10,6 @@ Public Enum lbeFormSizeType As Byte
     MiddleSize
     BigSize
     PopupFormSize
+    None = Normal : WorkingAreaSize = WorkingArea : HugeSize = 7
 End Enum
 End Namespace

@@ -26,6 +26,12 @@ Public Enum lbeSalesOrderType As Byte
     积分换储值 = 57
     储值换现金 = 58
     积分换现金 = 59
+    ' Other spellings of the same order types (callers in Summary and CSalesOrderHeaderTbl).
+    现金小票 = 销售单 : 普通销售 = 销售单 : PosSales = 销售单 : 充次 = 储次单 : ChargeCount = 储次单
+    充值 = 快速储值积分 : CheckIn = 快速储值积分 : 储值小票 = 快速储值积分 : 快速充值 = 快速储值积分
+    续充 = 规则储值单 : ChargeUp = 规则储值单 : 积分小票 = 储积分单 : PosSpentCount = 计次消费单
+    拒收商品 = 销售退货单 : 退货 = 销售退货单 : MbrRejected = 销售退货单 : 售卡 = 开卡收费单 : SalesCard = 开卡收费单
+    积分换奖品 = 积分换礼品 : 提现 = 储值换现金 : 提现手续费 = 积分换现金 : 积分换奖金 = 积分换现金
     ''' <summary>
     ''' UBound is 60, one past 积分换现金; 19 to 50 and 52 to 56 are unnamed.
     ''' </summary>

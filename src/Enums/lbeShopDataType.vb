@@ -10,5 +10,8 @@ Public Enum lbeShopDataType As Byte
     StoredValue
     StoredScore
     StoredMsg
+    Value = StoredValue : Score = StoredScore : Message = StoredMsg
+    StoredValueAmount = StoredValue : StoredScoreQty = StoredScore : StoredMsgCount = StoredMsg
+    StoredRecharge = 4 ' 充值记录: all entries, no data-kind condition
 End Enum
 End Namespace

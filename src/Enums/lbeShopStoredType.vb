@@ -10,5 +10,6 @@ Public Enum lbeShopStoredType As Byte
     DirectStored '直接储值
     TranslateData '转化数据
     MemberStored '会员消费
+    OpUserStoredValueChanged = DirectStored : TransferedFromSuperior = TranslateData
 End Enum
 End Namespace

@@ -8,5 +8,8 @@ Public Enum lbeUserGroupType As Byte
     子商盟管理员
     店面管理员
     店面收银员
+    注册人 = 5
+    自营拥有者 = 6
+    用户创建 = 7
 End Enum
 End Namespace

@@ -5,5 +5,6 @@ Namespace Enums
 Public Enum lbeValueCalcType
     ByPercent
     ByValue
+    ByIntegerUnit = ByValue
 End Enum
 End Namespace

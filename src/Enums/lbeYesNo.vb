@@ -8,5 +8,6 @@ Namespace Enums
 Public Enum lbeYesNo As Byte
     否
     是
+    Yes = 是 : Null = 255 ' Null: not set (CCoreParameterBase marks Changed = 255)
 End Enum
 End Namespace

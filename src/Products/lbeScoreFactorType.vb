@@ -8,5 +8,6 @@ Namespace Products
 Public Enum lbeScoreFactorType
     ByPercent
     ByValue
+    ByNumber = ByValue
 End Enum
 End Namespace

@@ -9,5 +9,6 @@ Public Enum lbeTextDisplayMode As Byte
     ShowSalesPrice
     ShowPurchasePrice
     ShopInventoryQty '店面库存
+    Normal = ShowSalesPrice : ShowPrice = ShowPurchasePrice : PurchasePrice = ShowPurchasePrice : ShowStdCost = 3 : ProductSalePrice = 4
 End Enum
 End Namespace

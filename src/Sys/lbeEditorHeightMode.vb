@@ -9,5 +9,6 @@ Public Enum lbeEditorHeightMode As Byte
     三倍行高
     四倍行高
     五倍行高
+    CustomHeigth = 自定义高度 : Occupy1Row = 一倍行高 : Occupy2Row = 二倍行高 : Occupy3Row = 三倍行高 : Occupy4Row = 四倍行高 : Occupy5Row = 五倍行高
 End Enum
 End Namespace
