@@ -258,6 +258,11 @@ Namespace lbDataAccessHelper.lbnDataAccess
             Return CLng(dt.Rows(0)(0))
         End Function
 
+        ''' <summary>Runs a query of the subclass's own; an empty table when it fails.</summary>
+        Protected Function OnExecSqlReturnDataTbl(ByVal sSql As String) As DataTable
+            Return SelectDB.GetDataTable(sSql)
+        End Function
+
         '--- grid
         Public Overridable Sub FillGrid(ByVal oGrid As Object, Optional ByVal bGetRecordCount As Boolean = True)
             Dim dt As DataTable = DB.GetDataTable(GetSelectAllSql())
