@@ -1,5 +1,5 @@
 Imports lbDataAccessHelper.lbnDataAccess
-Imports CFormat
+Imports VIPCardLibrary.CFormat
 Imports VIPCardLibrary.Sales
 
 Public Class CtlMemberInfo

@@ -7,7 +7,7 @@ Namespace AutoTasks
 ''' </summary>
 Public Class CAutoTaskItemRuleStoreVal
     Inherits TAutoTaskItemBase
-    Protected m_RuleStoredValHistoryRecord As CRuleStoredValHistoryTblEx.CRuleStoredValHistoryRecordEx
+    Protected m_RuleStoredValHistoryRecord As CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord
     Public Overrides Function ShouldToExec(ByVal dTime As Date) As Boolean
         If Me.Completed Then
             Return False
@@ -22,7 +22,7 @@ Public Class CAutoTaskItemRuleStoreVal
     Public Overrides Sub SetCompleted()
         Me.m_RuleStoredValHistoryRecord.Completed = 1
     End Sub
-    Public Sub New(ByVal oAutoTaskManager As CAutoTaskManager, ByVal oRuleStoredValHistoryRecord As CRuleStoredValHistoryTblEx.CRuleStoredValHistoryRecordEx)
+    Public Sub New(ByVal oAutoTaskManager As CAutoTaskManager, ByVal oRuleStoredValHistoryRecord As CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord)
         MyBase.New(oAutoTaskManager, lbeAutoTaskType.按规则定时充值)
         If oRuleStoredValHistoryRecord Is Nothing Then
             Throw New Exception("oRuleStoredValHistoryRecord is nothing.")
@@ -36,7 +36,7 @@ Public Class CAutoTaskItemRuleStoreVal
     ''' </summary>
     Public Overrides Function ExecTask() As Boolean
         Me.m_RuleStoredValHistoryRecord.GaveCount += 1
-        Dim oRuleStoredValHistoryRecordEx As CRuleStoredValHistoryTblEx.CRuleStoredValHistoryRecordEx = Me.m_RuleStoredValHistoryRecord
+        Dim oRuleStoredValHistoryRecordEx As CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord = Me.m_RuleStoredValHistoryRecord
         If oRuleStoredValHistoryRecordEx.GetDetail() Then
             Dim nGaveCount As Integer = oRuleStoredValHistoryRecordEx.GaveCount
             ' CInt rounds a fractional day count to the nearest whole number, halves to even.

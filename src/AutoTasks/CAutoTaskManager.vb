@@ -35,15 +35,15 @@ Public Class CAutoTaskManager
     Public Sub Clear()
         Me.m_AutoTaskItems.Clear()
     End Sub
-    Private m_RuleStoredValHistoryTblEx As CRuleStoredValHistoryTblEx
+    Private m_RuleStoredValHistoryTblEx As CRuleStoredValHistoryTbl
     ''' <summary>
     ''' Builds one task item per rule stored-value history row; the table stays referenced by the
     ''' manager while the items use its records.
     ''' </summary>
     Protected Sub OnLoadRuleStoredValHistory()
-        Me.m_RuleStoredValHistoryTblEx = New CRuleStoredValHistoryTblEx(Me.App)
+        Me.m_RuleStoredValHistoryTblEx = New CRuleStoredValHistoryTbl(Me.App)
         Me.m_RuleStoredValHistoryTblEx.LoadFromTable()
-        Dim oRuleStoredValHistoryRecordEx As CRuleStoredValHistoryTblEx.CRuleStoredValHistoryRecordEx
+        Dim oRuleStoredValHistoryRecordEx As CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord
         Dim oAutoTaskItemRuleStoreVal As CAutoTaskItemRuleStoreVal
         For I As Integer = 0 To Me.m_RuleStoredValHistoryTblEx.Rows.UBound
             oRuleStoredValHistoryRecordEx = Me.m_RuleStoredValHistoryTblEx.Rows(I)

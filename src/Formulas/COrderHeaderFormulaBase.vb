@@ -18,7 +18,6 @@ Namespace Formulas
 
         Protected m_MemberRecord As CMemberTbl.CMemberRecord
         Protected m_SalesOrderHeaderRecord As CSalesOrderHeaderTbl.CSalesOrderHeaderRecord
-        Protected m_MemberGradeRecord As CMemberGradeTbl.CMemberGradeRecord = Nothing
         Protected m_MemberStoredValHistoryRecord As CMemberStoredValHistoryTbl.CMemberStoredValHistoryRecord
         Protected m_ShopRecord As CShopTbl.CShopRecord
         Protected m_ShopParameterRecord As CShopParameterTbl.CShopParameterRecord
@@ -52,7 +51,6 @@ Namespace Formulas
         Protected Sub CreateOrder(ByVal oMemberRecord As CMemberTbl.CMemberRecord, ByVal oSalesOrderHeaderRecord As CSalesOrderHeaderTbl.CSalesOrderHeaderRecord)
             m_MemberRecord = oMemberRecord
             m_SalesOrderHeaderRecord = oSalesOrderHeaderRecord
-            m_MemberGradeRecord = Nothing
             m_IntroducerTbl = Nothing
             m_OrderDetailFormulaList.Clear()
             m_SalesWorkers.Clear()
@@ -106,13 +104,9 @@ Namespace Formulas
             End Get
         End Property
 
-        ''' <summary>
-        ''' The member's grade, read once per CreateOrder.
-        ''' </summary>
         Public ReadOnly Property MemberGradeRecord() As CMemberGradeTbl.CMemberGradeRecord
             Get
-                If m_MemberGradeRecord Is Nothing Then m_MemberGradeRecord = m_MemberRecord.GetGradeRecord()
-                Return m_MemberGradeRecord
+                Return m_MemberRecord.GetGradeRecord()
             End Get
         End Property
 

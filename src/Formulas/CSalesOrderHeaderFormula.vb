@@ -330,7 +330,7 @@ Public Class CSalesOrderHeaderFormula : Inherits COrderHeaderFormulaBase
     Public Overrides Sub Shipping()     '将整个订单发货
         With Me.SalesOrderHeaderRecord.OrderDetailTbl
             For i As Integer = 0 To .Rows.UBound
-                With .Rows(i)
+                With CType(.Rows(i), CSalesOrderDetailTbl.CSalesOrderDetailRecord)
                     ' Every line ships in full: nothing is marked as rejected.
                     .QtyRejected = 0.0F           '实际退货数量
                 End With

@@ -166,7 +166,7 @@ Namespace HumanResources
             Public Sub SetRights(ByVal oFuncIDDict As Generic.Dictionary(Of Integer, Integer))
                 ' Rights are stored only as the generated string. GetFuncDict rebuilds the
                 ' dictionary from FuncIDList, so the two round-trip through CFuncs.
-                Me.FuncIDList = VIPCardLibrary.Funcs.CFuncs.GenFuncIDList(oFuncIDDict)
+                Me.FuncIDList = VIPCardLibrary.CFuncs.GenFuncIDList(oFuncIDDict)
             End Sub
 
             ''' <summary>
@@ -175,7 +175,7 @@ Namespace HumanResources
             ''' <returns>GetFuncDict</returns>
             ''' <remarks></remarks>
             Public Function GetFuncDict() As Generic.Dictionary(Of Integer, Integer)
-                Return VIPCardLibrary.Funcs.CFuncs.GenFuncIDDict(FuncIDList)
+                Return VIPCardLibrary.CFuncs.GenFuncIDDict(FuncIDList)
             End Function
 
             Public Overrides Sub SyncWithFields(ByVal bRecordToField As Boolean)

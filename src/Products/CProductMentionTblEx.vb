@@ -46,7 +46,7 @@ Namespace Products
 
             Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
                 Dim x As CProductMentionRecordEx, y As CProductMentionRecordEx
-                x = obj
+                x = CType(obj, CProductMentionRecordEx)
                 y = x
 
                 ' Name, type, values and worker are not compared. Two rows with the same shop,

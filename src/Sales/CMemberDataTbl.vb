@@ -97,30 +97,6 @@ Public Class CMemberDataTbl
         oApp.DB.NonQuery(sSql, CommandType.Text, oParam)
     End Sub
 
-    ''' <summary>
-    ''' Writes each field that has a bound control into it: the combo text for coded fields, the
-    ''' value in the field's TextFormat otherwise, and nothing for an unset date.
-    ''' </summary>
-    Friend Shared Sub gSetFormatedTextToControls(ByVal oFields As TFieldList)
-        For i As Integer = 0 To oFields.UBound
-            Dim oField As TField = oFields.Item(i)
-            If oField.HasBindedControl() Then
-                Dim v As Object = oField.Value
-                Dim sText As String
-                If oField.ComboBoxFillItems.Count() > 0 Then
-                    sText = oField.ComboBoxFillItems.GetValue(CInt(v))
-                ElseIf TypeOf v Is Date AndAlso CDate(v) <= CFormat.MinValidedDate Then
-                    sText = ""
-                ElseIf Len(oField.TextFormat) > 0 Then
-                    sText = Format(v, oField.TextFormat)
-                Else
-                    sText = CStr(v)
-                End If
-                oField.BindedControl.FormControl.Text = sText
-            End If
-        Next
-    End Sub
-
     Public Class CMemberDataRecord
         Inherits TVIPCardRecord
 
@@ -211,9 +187,6 @@ Public Class CMemberDataTbl
             MemberID = nMemberID
         End Sub
 
-        Public Sub SetFormatedTextToControls()
-            gSetFormatedTextToControls(Table.Fields)
-        End Sub
     End Class
 End Class
 End Namespace

@@ -94,7 +94,8 @@ Public Class CMemberTbl
     ''' </summary>
     Public Overrides Function OnGetWhereSegment_SelectAll() As String
         Dim sWhere As String = FdPrefix & "MemberID>0"
-        If CType(App, TVIPCardApplicationLib).CoreParameter.ConsumeParams.禁止各店之间会员共享 = lbeYesNo.是 Then
+        If TypeOf App Is TVIPCardApplicationLib AndAlso Not App.CurrentUser Is Nothing AndAlso _
+            CType(App, TVIPCardApplicationLib).CoreParameter.ConsumeParams.禁止各店之间会员共享 = lbeYesNo.是 Then
             With App.CurrentUser
                 If Not (.IsRegistryUser OrElse .IsShopOwner) Then
                     Dim sShops As String = .GetManagedShopWhereList()
@@ -386,14 +387,6 @@ Public Class CMemberTbl
                 DB.NonQuery(DB.UpdateHead & Table.TableName & " set InUsing=1 where RegisterID=" & RegisterID & " and MemberID=" & MemberID)
                 InUsing = 1
             End If
-        End Sub
-
-        ''' <summary>
-        ''' The field values as the bound controls show them: combo texts for coded fields, the
-        ''' field's TextFormat for the rest.
-        ''' </summary>
-        Public Sub SetFormatedTextToControls()
-            CMemberDataTbl.gSetFormatedTextToControls(Table.Fields)
         End Sub
 
         ''' <summary>

@@ -3,7 +3,7 @@ Imports lbDataAccessHelper.lbnDataAccess
 Namespace Sales
 ''' <summary>
 ''' Detail rows numbered 1..n under one key of their parent record (a member grade, a shop, a time
-''' frame). The key column takes the parent's name, e.g. MemberGradeID or ShopID, and is filled from
+''' frame, an order). The key column takes the parent's name, e.g. MemberGradeID or ShopID, and is filled from
 ''' the parent record's member of the same name.
 ''' </summary>
 Public MustInherit Class TKeyLineDetailTbl
@@ -28,9 +28,12 @@ Public MustInherit Class TKeyLineDetailTbl
     ''' <summary>
     ''' The parent's key value, or 0 without a parent (then every row of the merchant is selected).
     ''' </summary>
-    Public Function ParentKeyValue() As Integer
+    Public Function ParentKeyValue() As Long
         If m_ParentRecord Is Nothing Then Return 0
-        Return CInt(CallByName(m_ParentRecord, m_ParentKey, CallType.Get))
+        Dim oType As Type = m_ParentRecord.GetType()
+        Dim oField As System.Reflection.FieldInfo = oType.GetField(m_ParentKey)
+        If Not oField Is Nothing Then Return CLng(oField.GetValue(m_ParentRecord))
+        Return CLng(oType.GetProperty(m_ParentKey).GetValue(m_ParentRecord, Nothing))
     End Function
 
     Public Overrides Function OnGetWhereSegment_SelectAll() As String
@@ -81,7 +84,7 @@ Public MustInherit Class TKeyLineDetailTbl
 
     Public MustInherit Class TKeyLineDetailRecord
         Inherits TVIPCardRecord
-        Public ParentKeyID As Integer = 0
+        Public ParentKeyID As Long = 0
         Public LineNumber As Short = 0
 
         Public Sub New(ByVal oTable As TKeyLineDetailTbl)

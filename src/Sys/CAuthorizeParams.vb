@@ -29,7 +29,7 @@ Namespace Sys
                 If ParamRecord.SQ_IncreaseCount <> value Then
                     ParamRecord.SQ_IncreaseCount = value
                     ParamRecord.Table.Fields("SQ_IncreaseCount").Value = value
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property
@@ -45,7 +45,7 @@ Namespace Sys
                 If ParamRecord.SQ_MemberStoreValue <> value Then
                     ParamRecord.SQ_MemberStoreValue = value
                     ParamRecord.Table.Fields("SQ_MemberStoreValue").Value = value
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property
@@ -61,7 +61,7 @@ Namespace Sys
                 If ParamRecord.SQ_RejectOrder <> value Then
                     ParamRecord.SQ_RejectOrder = value
                     ParamRecord.Table.Fields("SQ_RejectOrder").Value = value
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property
@@ -77,7 +77,7 @@ Namespace Sys
                 If ParamRecord.SQ_ScoreConvert <> value Then
                     ParamRecord.SQ_ScoreConvert = value
                     ParamRecord.Table.Fields("SQ_ScoreConvert").Value = value
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property
@@ -93,7 +93,7 @@ Namespace Sys
                 If ParamRecord.SQ_MemberRejectProduct <> value Then
                     ParamRecord.SQ_MemberRejectProduct = value
                     ParamRecord.Table.Fields("SQ_MemberRejectProduct").Value = value
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property
@@ -113,7 +113,7 @@ Namespace Sys
                     ParamRecord.EnableEmployeeMention = value
                     ' Writes the flag back into bit 0 of the bit array field.
                     ParamRecord.UpdateBitArrayFieldVal(0)
-                    Me.Changed() = True
+                    Me.Changed = 255
                 End If
             End Set
         End Property

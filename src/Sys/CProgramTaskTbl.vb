@@ -110,7 +110,7 @@ Namespace Sys
         Public Overrides Function OnGetWhereSegment_DeleteAll() As String
             Dim sWhere As String
             sWhere = "(" & Me.FdPrefix _
-              & "OpUserID=" & Me.App.CurrentUser.OpUserID _
+              & "OpUserID=" & Me.App.CurrentUser.UserID _
               & " or " & Me.FdPrefix & "SharedWithAll=" & CType(1, Byte) _
               & ")"
             Return Me.MergeWhere_And(MyBase.OnGetWhereSegment_DeleteAll, sWhere)

@@ -1,3 +1,4 @@
+Imports VIPCardLibrary.Enums
 Namespace Sys
 ''' <summary>
 ''' Lists the parameter categories. Picking one shows its object in the grid. Edits are submitted on

@@ -40,7 +40,7 @@ Namespace lbnImport
                     ' header cells are read along that fixed line, stopping at the first empty
                     ' one.
                     For i = 1 To 100
-                        s = .Item(c, i)
+                        s = .CellText(c, i)
                         If Len(s) < 1 Then Exit For
                         Dim col As New CExcelColumn(i, s, s)
                         Dim f As TFieldBase

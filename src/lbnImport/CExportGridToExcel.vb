@@ -15,7 +15,7 @@ Namespace lbnImport
         Protected MustOverride Function OnColumnVisible(ByVal nCol As Integer) As Boolean
         Protected MustOverride Function OnGridColumnWidth(ByVal nCol As Integer) As Integer
 
-        Public Sub New(ByVal oIExcelOperation As VIPCardLibrary.IExcelOperation)
+        Public Sub New(ByVal oIExcelOperation As VIPCardLibrary.lbnImport.IExcelOperation)
             MyBase.New(oIExcelOperation)
         End Sub
 

@@ -52,6 +52,13 @@ Public Class CRuleStoredValHistoryTbl
         End With
     End Sub
 
+    ''' <summary>
+    ''' All rule top-ups of the merchant, each carrying its own member and order (the auto tasks).
+    ''' </summary>
+    Public Sub New(ByVal oApp As TCommonApplicationLib)
+        Me.New(oApp, Nothing, Nothing)
+    End Sub
+
     Public ReadOnly Property MemberRecord() As CMemberTbl.CMemberRecord
         Get
             Return m_MemberRecord
@@ -111,15 +118,19 @@ Public Class CRuleStoredValHistoryTbl
         Public GaveCount As Integer = 0
         Public Ignored As Byte = 0
 
+        Private m_OrderID As Long = 0
+        Private m_MemberID As Integer = 0
         Public ReadOnly Property OrderID() As Long
             Get
-                ' OrderID and MemberID are never stored on the record. They come from the records
-                ' the table was built with, so saving needs both to be set or this throws.
+                ' OrderID and MemberID come from the records the table was built with; a table
+                ' built without them (all rows) keeps the values read from each row.
+                If DirectCast(Me.Table, CRuleStoredValHistoryTbl).SalesOrderHeaderRecord Is Nothing Then Return m_OrderID
                 Return DirectCast(Me.Table, CRuleStoredValHistoryTbl).SalesOrderHeaderRecord.OrderID
             End Get
         End Property
         Public ReadOnly Property MemberID() As Integer
             Get
+                If Me.MemberRecord Is Nothing Then Return m_MemberID
                 Return Me.MemberRecord.MemberID
             End Get
         End Property
@@ -170,8 +181,9 @@ Public Class CRuleStoredValHistoryTbl
                     .Item("GaveCount").Value = Me.GaveCount
                     .Item("Ignored").Value = Me.Ignored
                 Else
-                    ' OrderID and MemberID are not read back, because they are always taken from
-                    ' the owning table's member and order.
+                    ' OrderID and MemberID are kept for tables built without a member and order.
+                    Me.m_OrderID = .Item("OrderID").Value
+                    Me.m_MemberID = .Item("MemberID").Value
                     Me.RuleStoreID = .Item("RuleStoreID").Value
                     Me.ShopID = .Item("ShopID").Value
                     Me.Completed = .Item("Completed").Value

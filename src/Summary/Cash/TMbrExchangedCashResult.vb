@@ -24,7 +24,7 @@ Namespace Summary.Cash
             Dim oEnquiry As New Sales.Order.CSalesOrderHeaderEnquiry(New Sales.Order.CSalesOrderHeaderTbl(App, False, Enums.lbeSalesOrderType.Unknown))
             ' The parentheses hold both order types within the parent's filter; an unbracketed or
             ' would let fee orders through outside it.
-            oEnquiry.UserFilterWhere = ParentEnquiry.GetWhereSegment & " and (a.OrderType=" & CStr(Sales.Order.lbeSalesOrderType.提现) & " or a.OrderType=" & CStr(Sales.Order.lbeSalesOrderType.提现手续费) & ")"
+            oEnquiry.UserFilterWhere = ParentEnquiry.GetWhereSegment & " and (a.OrderType=" & CStr(Enums.lbeSalesOrderType.提现) & " or a.OrderType=" & CStr(Enums.lbeSalesOrderType.提现手续费) & ")"
             Return oEnquiry
         End Function
 

@@ -136,7 +136,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         Public Sub New()
         End Sub
         ''' <summary>bAllowDupKey False: adding an existing key replaces its text.</summary>
-        Public Sub New(ByVal eSortBy As SortByMode, ByVal bAllowDupKey As Boolean)
+        Public Sub New(ByVal eSortBy As SortByMode, Optional ByVal bAllowDupKey As Boolean = False)
             m_SortBy = eSortBy
             m_AllowDupKey = bAllowDupKey
         End Sub

@@ -125,6 +125,9 @@ Namespace lbDataAccessHelper.lbnDataAccess
             End Select
             Return False
         End Function
+        Friend Function IsImage() As Boolean
+            Return m_DataCategory = MyDataCategory.Image32K OrElse m_DataCategory = MyDataCategory.ImageUnLimited
+        End Function
         Friend Function IsBinary() As Boolean
             Select Case m_DataCategory
                 Case MyDataCategory.Lng8Data, MyDataCategory.Image32K, MyDataCategory.ImageUnLimited
@@ -139,6 +142,8 @@ Namespace lbDataAccessHelper.lbnDataAccess
             If m_DataCategory = MyDataCategory.DateTimeData Then Return ToDate(v)
             If m_DataCategory = MyDataCategory.MDC_Calc Then Return If(v Is Nothing OrElse TypeOf v Is DBNull, 0D, v)
             If v Is Nothing OrElse TypeOf v Is DBNull Then Return ""
+            ' Unspecified (loose joined fields) keeps the value as read; text categories hold strings.
+            If m_DataCategory = MyDataCategory.UnspeifiedData Then Return v
             Return CStr(v)
         End Function
         ''' <summary>The zero date that stands for NULL.</summary>

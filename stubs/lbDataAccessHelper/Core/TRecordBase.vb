@@ -219,7 +219,10 @@ Namespace lbDataAccessHelper.lbnDataAccess
             If bOK Then
                 Dim oFields As New List(Of TField)
                 For i As Integer = 0 To m_Table.Fields.UBound
-                    If m_Table.Fields(i).IsTableField() Then oFields.Add(m_Table.Fields(i))
+                    With m_Table.Fields(i)
+                        ' An image left out of the select list (Nothing) is not written over by an update.
+                        If .IsTableField() AndAlso (bInsert OrElse Not .IsImage() OrElse .Value IsNot Nothing) Then oFields.Add(m_Table.Fields(i))
+                    End With
                 Next
                 bOK = pWrite(bInsert, oFields)
             End If

@@ -177,9 +177,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         End Function
         Private Function GetFieldSelectRef(ByVal oFld As TField, ByVal sTableAlias As String) As String
             If oFld.IsTableField() Then
-                If oFld.MyDataCategory = MyDataCategory.Image32K OrElse oFld.MyDataCategory = MyDataCategory.ImageUnLimited Then
-                    If Not AllowLoadBigData Then Return ""
-                End If
+                If oFld.IsImage() AndAlso Not AllowLoadBigData Then Return ""
                 Return oFld.GetSelectRef(sTableAlias)
             End If
             Select Case oFld.FieldCategory

@@ -39,7 +39,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         ''' joined, formula and other unstored fields (both = every field); ShowGridField/Visible = only
         ''' fields shown in the grid. Detail adds no condition.
         ''' </summary>
-        Public Shared Function TakesField(ByVal oField As TField, ByVal eOption As lbeEnquiryFieldGetOption) As Boolean
+        Private Shared Function TakesField(ByVal oField As TField, ByVal eOption As lbeEnquiryFieldGetOption) As Boolean
             Dim eKind As lbeEnquiryFieldGetOption = eOption And (lbeEnquiryFieldGetOption.FieldGetSaveValue Or lbeEnquiryFieldGetOption.FieldGetChangeValue)
             If eKind <> 0 Then
                 If oField.IsTableField() Then
@@ -63,22 +63,6 @@ Namespace lbDataAccessHelper.lbnDataAccess
             Next
             Return -1
         End Function
-
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return m_Items.Count
-            End Get
-        End Property
-
-        Public Function UBound() As Integer
-            Return m_Items.Count - 1
-        End Function
-
-        Default Public ReadOnly Property Item(ByVal nIndex As Integer) As TField
-            Get
-                Return m_Items(nIndex)
-            End Get
-        End Property
 
         ''' <summary>The field of that name, or Nothing.</summary>
         Public Function ItemByName(ByVal sName As String) As TField
@@ -135,28 +119,20 @@ Namespace lbDataAccessHelper.lbnDataAccess
         End Sub
 
         ''' <summary>
-        ''' Compares the grid's saved columns with the shown fields: oOverdue gets the names no longer
-        ''' shown, oNew the shown fields the grid lacks (keys 1, 2, ...).
+        ''' Compares the grid's saved columns with the enquiry: oOverdue gets the names the enquiry no
+        ''' longer has, oNew the shown fields the grid lacks (keys 1, 2, ...).
         ''' </summary>
         Public Sub PickOutOverdueAndNewFields(ByVal oGridFields As TIntKeyValueList, ByRef oOverdue As TIntKeyValueList, ByRef oNew As TIntKeyValueList)
-            oOverdue = New TIntKeyValueList(TIntKeyValueList.SortByMode.ByKey, False)
-            oNew = New TIntKeyValueList(TIntKeyValueList.SortByMode.ByKey, False)
-            Dim oShown As New List(Of String)
-            For Each oField As TField In m_Items
-                If oField.ShowInGrid Then oShown.Add(oField.Name)
-            Next
-            Dim oGrid As New List(Of String)
+            oOverdue = New TIntKeyValueList()
+            oNew = New TIntKeyValueList()
+            Dim oInGrid As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For i As Integer = 0 To oGridFields.UBound
                 Dim sName As String = oGridFields(i).Value
-                oGrid.Add(sName)
-                If Not oShown.Exists(Function(s) String.Equals(s, sName, StringComparison.OrdinalIgnoreCase)) Then
-                    oOverdue.Add(oOverdue.Count + 1, sName)
-                End If
+                oInGrid.Add(sName)
+                If Not ContainsKey(sName) Then oOverdue.Add(oOverdue.Count() + 1, sName)
             Next
-            For Each sName As String In oShown
-                If Not oGrid.Exists(Function(s) String.Equals(s, sName, StringComparison.OrdinalIgnoreCase)) Then
-                    oNew.Add(oNew.Count + 1, sName)
-                End If
+            For Each oField As TField In m_Items
+                If oField.ShowInGrid AndAlso Not oInGrid.Contains(oField.Name) Then oNew.Add(oNew.Count() + 1, oField.Name)
             Next
         End Sub
     End Class
@@ -216,8 +192,10 @@ Namespace lbDataAccessHelper.lbnDataAccess
 
 #Region "segments"
         Protected Overridable Function OnGetSelectAllSql() As String
+            ' The FROM segment is built first: connect hooks set the aliases the field list uses.
+            Dim sFrom As String = GetConnectedTableList()
             OnUpdateTableAlias()
-            Return DB.SelectHead & GetSelectedFieldList() & ValidatedFrom(GetConnectedTableList()) & vbCrLf & _
+            Return DB.SelectHead & GetSelectedFieldList() & ValidatedFrom(sFrom) & vbCrLf & _
                 ValidatedWhere(GetWhereSegment()) & vbCrLf & ValidatedOrderBy(GetOrderBySegment())
         End Function
 
