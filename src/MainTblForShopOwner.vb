@@ -51,7 +51,7 @@ Public Class TMainTblRecordForShopOwner
             If bRecordToField = True Then
                 ' Only the record-to-field direction writes the owner ID. Reading fields back
                 ' leaves the record's ShopOwnerUserID untouched.
-                If .ContainsKey("ShopOwnerUserID") Then .Item("ShopOwnerUserID").Value = ShopOwnerUserID
+                If .ContainsKey("ShopOwnerUserID") Then .Item("ShopOwnerUserID").Value = CurShopOwnerUserID
             Else
             End If
         End With

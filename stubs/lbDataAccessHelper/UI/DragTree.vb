@@ -164,12 +164,6 @@ Namespace lbDataAccessHelper.lbnDragTree
                 If oItem IsNot Nothing AndAlso oItem.AutoExpanded Then oNode.Expand()
             Next
         End Sub
-
-        ''' <summary>The item of the selected node, or Nothing.</summary>
-        Public Function SelectedItem() As ITreeViewMgrTreeNode
-            If m_TreeView.SelectedNode Is Nothing Then Return Nothing
-            Return TryCast(m_TreeView.SelectedNode.Tag, ITreeViewMgrTreeNode)
-        End Function
     End Class
 
     ''' <summary>

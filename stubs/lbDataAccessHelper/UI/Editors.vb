@@ -43,13 +43,6 @@ Namespace lbDataAccessHelper.lbnDataAccess
             End Set
         End Property
 
-        ''' <summary>The inner editor control.</summary>
-        Public ReadOnly Property Editor() As Control
-            Get
-                Return m_Editor
-            End Get
-        End Property
-
         Public Property LabelWidth() As Integer
             Get
                 Return m_Label.Width

@@ -18,6 +18,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
             Dim oView As DataGridView = DirectCast(oGrid, DataGridView)
             If Not m_Tables.ContainsKey(oView) Then
                 AddHandler oView.CellFormatting, AddressOf pCellFormatting
+                AddHandler oView.DataBindingComplete, Sub(s, e) pApplyColumns(oView)
                 AddHandler oView.Disposed, Sub(s, e) m_Tables.Remove(oView)
             End If
             m_Tables(oView) = oTable
@@ -28,23 +29,31 @@ Namespace lbDataAccessHelper.lbnDataAccess
                 .AllowUserToAddRows = False
                 .AllowUserToDeleteRows = False
                 .DataSource = dt
-                For Each oColumn As DataGridViewColumn In .Columns
-                    oColumn.ReadOnly = True
-                    If oTable IsNot Nothing AndAlso oTable.Fields.ContainsKey(oColumn.DataPropertyName) Then
-                        Dim oField As TField = oTable.Fields(oColumn.DataPropertyName)
-                        oColumn.HeaderText = oField.Text
-                        oColumn.Visible = oField.ShowInGrid AndAlso oField.UserShowInGrid
-                        If Len(oField.TextFormat) > 0 Then oColumn.DefaultCellStyle.Format = oField.TextFormat
-                    End If
-                Next
-                Dim oArgs As CGridOpArgs = If(oTable Is Nothing, Nothing, oTable.GridOpArgs)
-                .ReadOnly = True
-                If oArgs IsNot Nothing AndAlso oArgs.InsertCheckedColumnAtFirst Then
-                    .Columns.Insert(0, New DataGridViewCheckBoxColumn With {.Name = CheckedColumnName, .HeaderText = "",
-                                    .Width = 24, .ReadOnly = Not oArgs.EditableCheckedColumn})
-                    .ReadOnly = Not oArgs.EditableCheckedColumn
-                End If
             End With
+            pApplyColumns(oView)
+        End Sub
+
+        ''' <summary>Field captions, visibility and formats on the generated columns, and the checked column.</summary>
+        Private Sub pApplyColumns(ByVal oView As DataGridView)
+            Dim oTable As TTableBase = Nothing
+            If oView.Columns.Count = 0 OrElse Not m_Tables.TryGetValue(oView, oTable) OrElse oTable Is Nothing Then Return
+            Dim oArgs As CGridOpArgs = oTable.GridOpArgs
+            Dim bChecked As Boolean = oArgs IsNot Nothing AndAlso oArgs.InsertCheckedColumnAtFirst
+            oView.ReadOnly = Not (bChecked AndAlso oArgs.EditableCheckedColumn)
+            For Each oColumn As DataGridViewColumn In oView.Columns
+                If oColumn.Name = CheckedColumnName Then Continue For
+                oColumn.ReadOnly = True
+                If oTable.Fields.ContainsKey(oColumn.DataPropertyName) Then
+                    Dim oField As TField = oTable.Fields(oColumn.DataPropertyName)
+                    oColumn.HeaderText = oField.Text
+                    oColumn.Visible = oField.ShowInGrid AndAlso oField.UserShowInGrid
+                    If Len(oField.TextFormat) > 0 Then oColumn.DefaultCellStyle.Format = oField.TextFormat
+                End If
+            Next
+            If bChecked AndAlso Not oView.Columns.Contains(CheckedColumnName) Then
+                oView.Columns.Insert(0, New DataGridViewCheckBoxColumn With {.Name = CheckedColumnName, .HeaderText = "", .Width = 24})
+            End If
+            If bChecked Then oView.Columns(CheckedColumnName).ReadOnly = Not oArgs.EditableCheckedColumn
         End Sub
 
         ''' <summary>Shows the text of a key for fields with ComboBoxFillItems.</summary>

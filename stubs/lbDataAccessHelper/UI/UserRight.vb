@@ -134,12 +134,6 @@ Namespace lbDataAccessHelper.lbnUserRight
             m_ButtonText = sButtonText
         End Sub
 
-        Public ReadOnly Property UR() As CRightManager
-            Get
-                Return m_UR
-            End Get
-        End Property
-
         Public Function GetButtonText() As String
             Return m_ButtonText
         End Function
