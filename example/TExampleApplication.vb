@@ -46,7 +46,9 @@ Public Class TExampleApplication
         Dim bNew As Boolean = Not File.Exists(sDBFile)
         m_DB = New lbnDB.lbcDBBase(sDBFile)
         If bNew Then
-            For Each sScript As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database"), "*.sql")
+            Dim aScripts() As String = Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database"), "*.sql")
+            Array.Sort(aScripts)
+            For Each sScript As String In aScripts
                 If Not m_DB.RunScriptFile(sScript) Then Return False
             Next
         End If

@@ -20,40 +20,41 @@ Public MustInherit Class TVIPCardApplicationLib
     End Sub
 
     ''' <summary>
-    ''' Logs a user of a merchant on. The merchant's registration (VIP_Registry, found by its login
-    ''' account) must be in state 正常 and not past its cut-off date; the user (VIP_Users, by work
-    ''' number) must be enabled and give the right password. Then the register, registry row, user,
-    ''' operating shop and its owner are set and the logon is written to Sys_LoginHistory. A refusal
-    ''' sets nothing and leaves the reason in DB.Errors.
+    ''' Opens the merchant whose registration (VIP_Registry) has this login account: its RegisterID and
+    ''' registry row are then what every table works on. False, with the reason in DB.Errors, when no
+    ''' such registration exists.
     ''' </summary>
-    Public Function Logon(ByVal sRegAccountID As String, ByVal sWorkerNo As String, ByVal sPassword As String) As Boolean
+    Public Function OpenRegistry(ByVal sRegAccountID As String) As Boolean
         Dim oRegTbl As New CRegistryTbl(Me)
         Dim oDataTbl As DataTable = DB.GetDataTable(DB.SelectHead & "* from " & oRegTbl.TableName & _
             " where DeleteFlag=0 and RegAccountID=" & DB.AddC(sRegAccountID))
         If oDataTbl.Rows.Count < 1 Then Return pRefuse("帐号不存在: " & sRegAccountID)
-        Dim oRegistry As CRegistryTbl.CRegistryRecord = oRegTbl.NewRecord(lbeRecordState.Readonly)
-        oRegistry.GetValuesFromDataTbl(oDataTbl, 0)
-        If oRegistry.RegState <> Enums.lbeRegState.正常 Then Return pRefuse("帐号未启用或已停用!")
-        If oRegistry.Cut_Off_Date < Today Then Return pRefuse("帐号已于" & Format(oRegistry.Cut_Off_Date, "yyyy-MM-dd") & "到期!")
-
-        Dim nOldRegisterID As Integer = m_RegisterID
+        m_RegistryInfo = oRegTbl.NewRecord(lbeRecordState.Readonly)
+        m_RegistryInfo.GetValuesFromDataTbl(oDataTbl, 0)
         m_RegisterID = CInt(oDataTbl.Rows(0).Item("RegisterID"))
-        Dim oUser As CUserTbl.CUserRecord = New CUserTbl(Me).NewRecord(lbeRecordState.Readonly)
-        If Not oUser.GetDetailExtend(sWorkerNo) OrElse oUser.DeleteFlag > 0 OrElse oUser.Password <> sPassword Then
-            m_RegisterID = nOldRegisterID
-            Return pRefuse("工号或密码错误!")
-        End If
-        If oUser.State <> Enums.lbeState.Enabled Then
-            m_RegisterID = nOldRegisterID
-            Return pRefuse("用户已禁用: " & sWorkerNo)
-        End If
-
-        m_RegistryInfo = oRegistry
-        m_CurrentUser = oUser
-        oUser.LoginTime = Now
+        m_CurrentUser = Nothing
         m_CacheContainer = Nothing
         m_CoreParameter = Nothing
         m_ClientProfessionRecord = Nothing
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Logs a user of a merchant on, as a host does it: the merchant is opened (OpenRegistry), then the
+    ''' user (VIP_Users, by work number) must be enabled and give the right password. Then the user,
+    ''' operating shop and its owner are set and the logon is written to Sys_LoginHistory. A refusal
+    ''' sets no user and leaves the reason in DB.Errors.
+    ''' </summary>
+    Public Function Logon(ByVal sRegAccountID As String, ByVal sWorkerNo As String, ByVal sPassword As String) As Boolean
+        If Not OpenRegistry(sRegAccountID) Then Return False
+        Dim oUser As CUserTbl.CUserRecord = New CUserTbl(Me).NewRecord(lbeRecordState.Readonly)
+        If Not oUser.GetDetailExtend(sWorkerNo) OrElse oUser.DeleteFlag > 0 OrElse oUser.Password <> sPassword Then
+            Return pRefuse("工号或密码错误!")
+        End If
+        If oUser.State <> Enums.lbeState.Enabled Then Return pRefuse("用户已禁用: " & sWorkerNo)
+
+        m_CurrentUser = oUser
+        oUser.LoginTime = Now
         m_OpShopID = oUser.OpShopID
         m_OpParentShopID = CacheContainer.GetShopParentID(m_OpShopID)
         m_ShopOwnerUserID = CacheContainer.GetShopOwnerUserID(m_OpShopID)

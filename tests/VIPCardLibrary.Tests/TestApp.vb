@@ -1,4 +1,6 @@
+Imports lbDataAccessHelper.lbnDataAccess
 Imports VIPCardExample
+Imports VIPCardLibrary.VIPServer.Registry
 
 ''' <summary>The example's application on a fresh database file, as a host creates it.</summary>
 Public Module TestApp
@@ -9,6 +11,19 @@ Public Module TestApp
         Assert.False(oApp.DB.HasError(), "database not created")
         oApp.Init()
         Return oApp
+    End Function
+
+    ''' <summary>Adds a merchant's registration (as new, the state a sign-up leaves) and opens it.</summary>
+    Public Function OpenNewMerchant(ByVal oApp As TExampleApplication, ByVal sAccount As String, ByVal nRegisterID As Integer) As CRegistryTbl.CRegistryRecord
+        Dim oTbl As New CRegistryTbl(oApp)
+        oTbl.ChangeRegisterID(nRegisterID)
+        Dim oRec As CRegistryTbl.CRegistryRecord = oTbl.NewRecord(lbeRecordState.NewAdd)
+        oRec.RegAccountID = sAccount
+        oRec.RegWorkNo = "0001"
+        oRec.RegPassword = "pw-" & sAccount
+        Assert.True(oRec.SubmitExtend(False), "registration not stored")
+        Assert.True(oApp.OpenRegistry(sAccount))
+        Return oRec
     End Function
 
 End Module
