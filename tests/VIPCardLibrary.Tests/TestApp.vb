@@ -26,4 +26,16 @@ Public Module TestApp
         Return oRec
     End Function
 
+    ''' <summary>
+    ''' A fresh database with one merchant whose registrant user (CUserTbl.gCreateTopUser) is logged on,
+    ''' as a host's first start does it.
+    ''' </summary>
+    Public Function NewLoggedOnApp(Optional ByVal sAccount As String = "shop-a", Optional ByVal nRegisterID As Integer = 11) As TExampleApplication
+        Dim oApp = NewApp()
+        Dim oReg = OpenNewMerchant(oApp, sAccount, nRegisterID)
+        VIPCardLibrary.HumanResources.CUserTbl.gCreateTopUser(oApp, oReg)
+        Assert.True(oApp.Logon(sAccount, oReg.RegWorkNo, oReg.RegPassword), "logon refused")
+        Return oApp
+    End Function
+
 End Module
