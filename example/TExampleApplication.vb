@@ -15,7 +15,9 @@ Public Class TExampleApplication
     Private ReadOnly m_GridOP As New lbnDataAccess.CDataGridViewOperation
     Private m_AppService As TExampleAppService = Nothing
 
-    Public Sub New(ByVal sDBFile As String)
+    ''' <summary>The client over the database file; eAppType tCacheApplication makes it a cache client.</summary>
+    Public Sub New(ByVal sDBFile As String, Optional ByVal eAppType As lbnDataAccess.lbeApplicationType = lbnDataAccess.lbeApplicationType.tClientApplication)
+        MyBase.New(eAppType)
         ConnectToServer(sDBFile)
     End Sub
 

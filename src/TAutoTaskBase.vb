@@ -267,9 +267,7 @@ Public MustInherit Class TAutoTaskBase
     ''' Drops the folder part, then reads the text before the first dot as the date number.
     ''' </summary>
     Private Function pFileNameToLDate(sFileName As String) As Integer
-        If InStr(sFileName, "\") > 0 Then
-            sFileName = RightString(sFileName, "\")
-        End If
+        sFileName = IO.Path.GetFileName(sFileName)
         Return CInt(TxtToNum(LeftString(sFileName, ".")))
     End Function
 

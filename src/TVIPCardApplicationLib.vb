@@ -16,7 +16,11 @@ Public MustInherit Class TVIPCardApplicationLib
     Private m_ClientProfessionRecord As CClientProfessionTbl.CClientProfessionRecord = Nothing
 
     Sub New()
-        MyBase.New(lbnDataAccess.lbeApplicationType.tClientApplication, "VIPCardSystem_Client")
+        Me.New(lbnDataAccess.lbeApplicationType.tClientApplication)
+    End Sub
+    ''' <summary>A client of the given kind: tCacheApplication for one that keeps a cache of the server's tables (IsCacheApp).</summary>
+    Protected Sub New(ByVal eAppType As lbnDataAccess.lbeApplicationType)
+        MyBase.New(eAppType, "VIPCardSystem_Client")
     End Sub
 
     ''' <summary>

@@ -89,7 +89,7 @@ create table Human_EmployeeStoredValHistory (
     NonPointedMentionMoney money default 0,
     MentionNote nvarchar(35),
     SalesWorkerPointed tinyint default 0,
-    primary key (RegisterID, StoredID)
+    primary key (RegisterID, OrderID, StoredID)
 );
 GO
 
@@ -892,7 +892,7 @@ create table Sales_MemberStoredValHistory (
     ConsumedAmount int default 0,
     ReasonID tinyint default 0,
     Note nvarchar(50),
-    primary key (RegisterID, MemberID)
+    primary key (RegisterID, StoredID, OrderID, MemberID)
 );
 GO
 
@@ -1418,7 +1418,7 @@ create table Sys_Files (
     Insert_Date datetime,
     Modify_Date datetime,
     OpUserID int default 0,
-    FileID int default 0,
+    FileID bigint default 0,
     FileTitle nvarchar(50),
     FileBody image,
     primary key (RegisterID, FileID)
@@ -1515,7 +1515,7 @@ create table Sys_MsgMember (
     MsgTaskID int default 0,
     MemberID int default 0,
     WorkerNo int default 0,
-    primary key (RegisterID, MsgTaskID, MemberID)
+    primary key (RegisterID, MsgTaskID, MemberID, WorkerNo)
 );
 GO
 

@@ -174,6 +174,7 @@ Public Class CSaleCardHeaderFormula
 
             .StoredScoreQty = Me.SalesOrderHeaderRecord.StoredScoreQty
             .StoredSysScoreQty = Me.SalesOrderHeaderRecord.StoredSysScoreQty
+            .AccTotalScoreQty = .StoredScoreQty
 
 
 

@@ -220,6 +220,18 @@ Namespace Formulas
 
 
         ''' <summary>
+        ''' The incoming order and the receiver's history go into the same batch; the receiver's
+        ''' balance is raised after the save, like the giver's.
+        ''' </summary>
+        Protected Overrides Sub OnAddSpRecordsToBatchSubmit()
+            MyBase.OnAddSpRecordsToBatchSubmit()
+            Me.BatchSubmit.Add(m_TranSalesOrderHeaderRecord)
+            Me.BatchSubmit.Add(m_TranMemberStoredValHistoryRecord)
+            Dim oTranData As CMemberDataTbl.CMemberDataRecord = m_TranMemberRecord.MemberDataRecord
+            Me.UpdateCoreDataFuncList.AddObject(Sub() oTranData.OnUpdateCoreData(oTranData.IncreaseData), -1)
+        End Sub
+
+        ''' <summary>
         ''' Kept empty so no commission is worked out for transfers.
         ''' </summary>
         Protected Overrides Sub OnBeforeAddRecordsToBatchSubmit()

@@ -93,6 +93,7 @@ Namespace HumanResources
                 MyBase.SyncWithFields(bRecordToField)
                 With Me.Table.Fields
                     If bRecordToField Then
+                        .Item("UserID").Value = Me.AuthorizeCodeTbl.UserID
                         .Item("AuthorizeID").Value = Me.AuthorizeID
                         .Item("AuthorizeCode").Value = Me.AuthorizeCode
                     Else

@@ -47,6 +47,19 @@ Public Class CUGroupTbl
         Return New CUGroupTbl(App, False)
     End Function
 
+    ''' <summary>
+    ''' The registrant's group of the merchant (GroupID 1, lbeDefaultGroupID.联盟运营商) of type 注册人,
+    ''' made with the registrant user by CUserTbl.gCreateTopUser when the merchant has none yet.
+    ''' </summary>
+    Friend Shared Sub gCreateRegisterGroup(ByVal oApp As TCommonApplicationLib)
+        Dim oRecord As CUGroupRecord = New CUGroupTbl(oApp, False).NewRecord(lbeRecordState.Readonly)
+        oRecord.GroupID = lbeDefaultGroupID.联盟运营商
+        If oRecord.GetDetail() Then Return
+        oRecord.GroupName = lbeDefaultGroupID.联盟运营商.ToString()
+        oRecord.GroupType = lbeUserGroupType.注册人
+        oRecord.SubmitExtend(False)
+    End Sub
+
     Public Class CUGroupRecord
         Inherits TVIPCardRecord
         Public GroupID As Integer = 0

@@ -419,7 +419,7 @@ Namespace HumanResources
                                          " where DeleteFlag=0 and RegisterID=" & _
                                          Me.App.RegisterID & _
                                          " and ShopOwnerUserID=" & _
-                                         Me.DB.AddC(Me.WorkerNo)
+                                         Me.UserID
                     Dim oDataTable = Me.DB.GetDataTable(sSql)
                     oTbl.Rows.LoadFromTable(oDataTable)
                     Dim oDataTable2 = Me.DB.ExecProcReturnDT("lbsGetParentShops", 0, Me.App.RegisterID, Me.UserID)
@@ -665,6 +665,8 @@ Namespace HumanResources
                 oNewUser.Name = oNewUser.WorkerNo
             End If
             oNewUser.SubmitExtend(True)
+            CUGroupTbl.gCreateRegisterGroup(oApp)
+            CShopTbl.gCreateTopShop(oApp, oRegistryRecord, oNewUser.UserID)
             Return oNewUser
         End Function
 

@@ -54,6 +54,21 @@ Public Class CShopTbl
     Public Overrides Function GenValuesForRecAddModify(ByVal sender As Object, ByVal e As CUserFuncArgs) As Boolean
     End Function
 
+    ''' <summary>
+    ''' The merchant's top shop (ShopID 1, named after the registration's company or account, owned
+    ''' by the registrant user), made with that user by CUserTbl.gCreateTopUser when it is missing.
+    ''' </summary>
+    Friend Shared Sub gCreateTopShop(ByVal oApp As TCommonApplicationLib, ByVal oRegistryRecord As VIPServer.Registry.CRegistryTbl.CRegistryRecord, ByVal nOwnerUserID As Integer)
+        Dim oRecord As CShopRecord = New CShopTbl(oApp, False).NewRecord(lbeRecordState.Readonly)
+        oRecord.ShopID = 1
+        If oRecord.GetDetail() Then Return
+        oRecord.ShopName = IIf(Len(oRegistryRecord.CompanyName) > 0, oRegistryRecord.CompanyName, oRegistryRecord.RegAccountID)
+        oRecord.ShopOwnerUserID = nOwnerUserID
+        oRecord.ContactPerson = oRegistryRecord.ContactPerson
+        oRecord.PhoneNo = oRegistryRecord.ContactPhoneNo
+        oRecord.SubmitExtend(False)
+    End Sub
+
     Public Overrides Function OnGetWhereSegment_SelectAll() As String
         Dim sWhere As String = MyBase.OnGetWhereSegment_SelectAll()
         If m_UserRecord Is Nothing OrElse Not m_bUserFilterOn OrElse m_UserRecord.IsRegistryUser Then Return sWhere

@@ -102,6 +102,8 @@ Namespace Formulas.Undo
                 End If
                 .CommitTransaction()
             End With
+            ' Undone: the same object refuses a second undo.
+            m_RefSalesOrderHeaderRecord.DeleteFlag = 1
             Return True
         End Function
 

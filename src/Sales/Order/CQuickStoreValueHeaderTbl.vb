@@ -9,7 +9,7 @@ Public Class CQuickStoreValueHeaderTbl
     Inherits CSalesOrderHeaderTbl
 
     Public Sub New(ByVal oApp As TCommonApplicationLib)
-        MyBase.New(oApp, True)
+        MyBase.New(oApp, True, lbeSalesOrderType.快速储值积分)
     End Sub
 
 End Class

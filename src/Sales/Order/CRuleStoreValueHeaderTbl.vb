@@ -7,7 +7,7 @@ Public Class CRuleStoreValueHeaderTbl
     Inherits CSalesOrderHeaderTbl
 
     Public Sub New(ByVal oApp As TCommonApplicationLib)
-        MyBase.New(oApp, True)
+        MyBase.New(oApp, True, Enums.lbeSalesOrderType.规则储值单)
     End Sub
 
 End Class

@@ -48,7 +48,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         NotVisible = 1
         RelatedFromTypeTable1 = 2 : FactField = 2 : lbeSelectOnlyRealField = 2 : General = 2 : StdField = 2
         Derived = 2 : lbnJoinField = 2 : lbgSystemField = 2 : Item_Com = 2 : TableName = 2 : FldBeParam = 2
-        External = 2 : JustLink = 2 : CalcAndStored = 2 : StoredValueInfo = 2 : Lookups = 2
+        External = 2 : CalcAndStored = 2 : StoredValueInfo = 2 : Lookups = 2
         RelatedFromTypeTable2 = 3 : DetailField = 3 : lbeSelectOnlyVirtualField = 3 : Special = 3 : UserCanUse = 3
         FieldCategory_Value = 3
         RelatedFromTypeTable3 = 4 : JoinField = 4 : lbeReadOnlyVirtualField = 4
@@ -56,6 +56,8 @@ Namespace lbDataAccessHelper.lbnDataAccess
         RelatedFromTypeTable5 = 6
         ExpandMergeDisplay = 7
         ExpandMergeEdit = 8
+        ''' <summary>Read from whichever joined table holds the column: selected by its bare name.</summary>
+        JustLink = 9
     End Enum
 
     ''' <summary>State of a record: decides insert or update on submit.</summary>

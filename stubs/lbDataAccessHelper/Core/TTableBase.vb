@@ -185,6 +185,8 @@ Namespace lbDataAccessHelper.lbnDataAccess
                     Return oFld.GetSelectRef(Chr(AscW("b"c) + oFld.FieldCategory - lbeFieldCategory.RelatedFromTypeTable1))
                 Case lbeFieldCategory.IsInTable, lbeFieldCategory.NotVisible
                     Return oFld.GetSelectRef(sTableAlias)
+                Case lbeFieldCategory.JustLink
+                    Return oFld.GetSelectRef("")
             End Select
             Return ""
         End Function

@@ -160,6 +160,8 @@ Namespace lbDataAccessHelper.lbnDB
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Date Then Return CDate(v).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
             If TypeOf v Is [Enum] Then Return Convert.ToInt64(v)
+            ' A whole number beyond a double's 53 bits (a 64-bit ID) stays exact.
+            If TypeOf v Is Decimal AndAlso Math.Abs(CDec(v)) > 9007199254740992D AndAlso Math.Abs(CDec(v)) <= Long.MaxValue AndAlso Decimal.Truncate(CDec(v)) = CDec(v) Then Return CLng(v)
             If TypeOf v Is Single OrElse TypeOf v Is Decimal Then Return CDbl(CDec(v))
             If TypeOf v Is Char Then Return CStr(v)
             If TypeOf v Is String AndAlso nSize > 0 AndAlso CStr(v).Length > nSize Then Return CStr(v).Substring(0, nSize)
@@ -418,7 +420,8 @@ Namespace lbDataAccessHelper.lbnDB
         ''' Runs a .sql schema script batch by batch (a batch ends at a line "GO"), all of it or
         ''' nothing. A batch "create procedure Name @p1 type, @p2 type ... as body" is stored in
         ''' lb_procedures (replacing one of that name) instead of being run; other batches are
-        ''' statements separated by ";", translated like any SQL. False with the reason in Errors.
+        ''' statements separated by ";", translated like any SQL; a "create trigger" batch is one
+        ''' statement. False with the reason in Errors.
         ''' </summary>
         Public Function RunScriptFile(ByVal sFile As String) As Boolean
             OpenScope()
@@ -434,7 +437,9 @@ Namespace lbDataAccessHelper.lbnDB
                                          Execute("insert or replace into " & PROC_TABLE & " (ProcName, ParamList, Body) values (@Name, @Params, @Body)",
                                                  New Dictionary(Of String, Object) From {{"Name", m.Groups(1).Value}, {"Params", Unmask(m.Groups(2).Value, oLits)}, {"Body", Unmask(m.Groups(3).Value, oLits)}})
                                      Else
-                                         For Each sStmt In sMasked.Split(";"c)
+                                         ' A batch "create trigger ... begin ...; end" is one statement.
+                                         Dim aStmts() As String = If(Regex.IsMatch(sMasked, "^\s*create\s+trigger\b", RegexOptions.IgnoreCase), {sMasked}, sMasked.Split(";"c))
+                                         For Each sStmt In aStmts
                                              If sStmt.Trim().Length > 0 Then Execute(Unmask(TranslateMasked(sStmt), oLits), Nothing)
                                          Next
                                      End If
@@ -452,8 +457,9 @@ Namespace lbDataAccessHelper.lbnDB
         ''' <summary>
         ''' The one place where the T-SQL that the library sends becomes SQLite: string literals
         ''' are kept as they are (N'..' loses its N), comments are dropped, and in each statement
-        ''' getdate() becomes local now, isnull( becomes ifnull(, DateDiff(Day, a, b) the number of
-        ''' day boundaries from a to b, and "select [distinct] top n ..." ends in "limit n".
+        ''' getdate() becomes local now, isnull( becomes ifnull(, DateDiff(Day|Year, a, b) the number of
+        ''' day or year boundaries from a to b, DateAdd(Day|Year, n, d) the date moved by n, and
+        ''' "select [distinct] top n ..." ends in "limit n".
         ''' </summary>
         Private Shared Function Translate(ByVal sSQL As String) As String
             Dim oLits As New List(Of String)
@@ -500,15 +506,25 @@ Namespace lbDataAccessHelper.lbnDB
         Private Shared Function TranslateMasked(ByVal s As String) As String
             s = Regex.Replace(s, "\bgetdate\s*\(\s*\)", "datetime('now','localtime')", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bisnull\s*\(", "ifnull(", RegexOptions.IgnoreCase)
-            Const DATEDIFF As String = "\bdatediff\s*\(\s*(day|dd|d)\s*,"
-            Dim m As Match = Regex.Match(s, DATEDIFF, RegexOptions.IgnoreCase)
+            ' DateDiff(Day|Year, a, b): day or year boundaries from a to b; DateAdd(Day|Year, n, d).
+            Const DATEFN As String = "\b(datediff|dateadd)\s*\(\s*(day|dd|d|year|yyyy|yy)\s*,"
+            Dim m As Match = Regex.Match(s, DATEFN, RegexOptions.IgnoreCase)
             While m.Success
                 Dim nStart As Integer = m.Index + m.Length
                 Dim nComma As Integer = FindAtDepth0(s, nStart, ","c)
                 Dim nEnd As Integer = FindAtDepth0(s, nComma + 1, ")"c)
-                s = s.Substring(0, m.Index) & "cast(julianday(date(" & s.Substring(nComma + 1, nEnd - nComma - 1) & _
-                    ")) - julianday(date(" & s.Substring(nStart, nComma - nStart) & ")) as integer)" & s.Substring(nEnd + 1)
-                m = Regex.Match(s, DATEDIFF, RegexOptions.IgnoreCase)
+                Dim sA As String = s.Substring(nStart, nComma - nStart), sB As String = s.Substring(nComma + 1, nEnd - nComma - 1)
+                Dim bYear As Boolean = m.Groups(2).Value.StartsWith("y", StringComparison.OrdinalIgnoreCase)
+                Dim sNew As String
+                If String.Compare(m.Groups(1).Value, "dateadd", True) = 0 Then
+                    sNew = "datetime(" & sB & ",(" & sA & ")||' " & If(bYear, "years", "days") & "')"
+                ElseIf bYear Then
+                    sNew = "(cast(strftime('%Y'," & sB & ") as integer) - cast(strftime('%Y'," & sA & ") as integer))"
+                Else
+                    sNew = "cast(julianday(date(" & sB & ")) - julianday(date(" & sA & ")) as integer)"
+                End If
+                s = s.Substring(0, m.Index) & sNew & s.Substring(nEnd + 1)
+                m = Regex.Match(s, DATEFN, RegexOptions.IgnoreCase)
             End While
             m = Regex.Match(s, "^(\s*select\s+(?:distinct\s+)?)top\s*\(?\s*(\d+)\s*\)?\s*", RegexOptions.IgnoreCase)
             If m.Success Then s = m.Groups(1).Value & s.Substring(m.Length).TrimEnd() & " limit " & m.Groups(2).Value

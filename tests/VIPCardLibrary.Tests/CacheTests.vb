@@ -1,0 +1,113 @@
+Imports lbDataAccessHelper.lbnDataAccess
+Imports VIPCardExample
+Imports VIPCardLibrary
+Imports VIPCardLibrary.Cache
+Imports VIPCardLibrary.Products
+
+Public Class CacheTests
+
+    ''' <summary>The manager with every cache group registered, as a cache host builds it.</summary>
+    Private Shared Function NewCacheManager() As CTableCacheManager
+        Dim oMgr As New CTableCacheManager
+        Dim oGroups() As TTableCacheGroupBase = {New CTableCacheMustGroup(oMgr), New CTableCacheHumanGroup(oMgr), New CTableCacheHumanGroup.CTableCachePartitionGroup(oMgr),
+            New CTableCacheSalesGroup(oMgr), New CTableCacheSysGroup(oMgr), New CTableCacheProdGroup(oMgr), New CTableCachePurchGroup(oMgr),
+            New CTableCacheVIPGroup(oMgr), New CTableCacheAllTblGroup(oMgr), New CTableCacheDocGroup(oMgr)}
+        Return oMgr
+    End Function
+
+    Private Shared Function CacheUnit(ByVal oApp As TExampleApplication, ByVal sName As String) As CUnitTbl.CUnitRecord
+        Dim oRec As CUnitTbl.CUnitRecord = New CUnitTbl(oApp).NewRecord(lbeRecordState.NewAdd)
+        oRec.UnitName = sName
+        Assert.True(oRec.SubmitExtend(False), "unit not stored: " & sName)
+        Return oRec
+    End Function
+
+    Private Shared Function CacheRows(ByVal oApp As TExampleApplication, ByVal sSQL As String) As String
+        Return String.Join(",", oApp.DB.GetDataTable(sSQL).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Function
+
+    <Fact>
+    Public Sub J32_CacheGroupsRegisterTheirTablesAndBuildThemByName()
+        Dim oApp = NewLoggedOnApp()
+        Dim oMgr = NewCacheManager()
+        Assert.Equal("|Human|Partition|Sales|Sys|Prod|Purch|VIP||Doc", String.Join("|", oMgr.Groups.Select(Function(g) g.GroupName)))
+        Dim oMust As TTableCacheGroupBase = oMgr.Groups(0), oUnbuilt As New List(Of String)
+        For i As Integer = 0 To oMust.Count - 1
+            Dim oTbl As TVIPCardTable = oMgr.CreateTableByName(oApp, oMust(i).TableName)
+            If oTbl Is Nothing Then oUnbuilt.Add(oMust(i).TableName) : Continue For
+            Assert.Equal(oMust(i).TableName, oTbl.TableName)
+            oTbl.LoadSynchronizeRecords(oApp, Now.AddDays(-1), Now)
+            Assert.False(oApp.DB.HasError(), oMust(i).TableName)
+        Next
+        Assert.Equal("VIP_UserShops", String.Join(",", oUnbuilt))
+        Assert.IsType(Of VIPServer.Registry.CRegistryCacheTbl)(oMgr.CreateTableByName(oApp, "VIP_Registry"))
+        Assert.Null(oMgr.CreateTableByName(oApp, "Purch_OrderHeader"))
+        Dim oCaches = oMgr.Groups.SelectMany(Function(g) Enumerable.Range(0, g.Count).Select(Function(i) CType(g(i), CTableCache))).ToList()
+        Assert.Equal("Sys_NavigateHeader,VIP_Registry,Sales_Shop", String.Join(",", oCaches.Where(Function(c) c.StopClearCache).Select(Function(c) c.TableName)))
+        Assert.Equal(lbeTblTypeA.未设定, CType(oMust(0), CTableCache).TblTypeA)
+        Assert.Equal(lbeTblTypeA.产品相关表, CType(oMgr.Groups(5)(0), CTableCache).TblTypeA)
+        Assert.Equal(lbeTblTypeA.文档相关表, CType(oMgr.Groups(9)(0), CTableCache).TblTypeA)
+    End Sub
+
+    ''' <summary>A cache client over a fresh database file of its own.</summary>
+    Private Shared Function NewCacheApp() As TExampleApplication
+        Dim oApp As New TExampleApplication(IO.Path.Combine(IO.Path.GetTempPath(), "vipcard-cache-" & Guid.NewGuid().ToString("N") & ".db3"), lbeApplicationType.tCacheApplication)
+        Assert.False(oApp.DB.HasError(), "cache database not created")
+        Return oApp
+    End Function
+
+    <Fact>
+    Public Sub J33_SynchronizeBringsRowsChangedAndDeletedInTheWindowIntoTheCache()
+        Dim oServer = NewLoggedOnApp(), oCache = NewCacheApp()
+        Assert.True(oCache.IsCacheApp() AndAlso Not oServer.IsCacheApp())
+        Dim oMgr = NewCacheManager()
+        Dim oResults As New Dictionary(Of String, String), oProgress As New List(Of String)
+        AddHandler oMgr.SyncResult, Sub(sender, e) oResults(e.TableName) = e.UpdateRecordCount & "/" & e.DeleteRecordCount
+        AddHandler oMgr.SyncProgress, Sub(sender, e) If e.TableName = "Prod_Unit" Then oProgress.Add(e.Index & "/" & e.Maximum)
+
+        Dim oKg = CacheUnit(oServer, "kg"), oBox = CacheUnit(oServer, "box")
+        CacheUnit(oServer, "pcs")
+        oServer.DB.ExecSql("update Prod_Unit set LastEditDate='2000-01-01 00:00:00' where UnitName='pcs'")
+        Dim dStart As Date = Now.AddMinutes(-1)
+        Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
+        Assert.Equal("11 1 kg,11 2 box", CacheRows(oCache, "select RegisterID, UnitID, UnitName from Prod_Unit order by UnitID"))
+        Assert.Equal("2/0", oResults("Prod_Unit"))
+        Assert.Equal("1/0", oResults("VIP_Registry"))
+
+        ' box renamed, kg deleted long ago (outside the window): only the rename moves
+        oBox.UnitName = "carton"
+        Assert.True(oBox.SubmitExtend(False) AndAlso oKg.Delete())
+        oServer.DB.ExecSql("update Prod_Unit_Tombstone set DeletionDate='2000-01-02 00:00:00'")
+        Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
+        Assert.Equal("1 kg,2 carton", CacheRows(oCache, "select UnitID, UnitName from Prod_Unit order by UnitID"))
+        Assert.Equal("1/0", oResults("Prod_Unit"))
+
+        ' a window from 1999 takes the old deletion and the old edit too
+        oProgress.Clear()
+        Assert.True(oMgr.Synchronize(oServer, oCache, #1/1/1999#, Now))
+        Assert.Equal("2 carton,3 pcs", CacheRows(oCache, "select UnitID, UnitName from Prod_Unit order by UnitID"))
+        Assert.Equal("2/1", oResults("Prod_Unit"))
+        Assert.Equal("1/3,2/3,3/3", String.Join(",", oProgress))
+    End Sub
+
+    <Fact>
+    Public Sub J33_TheCacheAppPutsRowsToTheRecycleBinWithoutVetoes()
+        Dim oServer = NewLoggedOnApp(), oCache = NewCacheApp()
+        Dim oKg = CacheUnit(oServer, "kg")
+        Dim oProduct As CProductTbl.CProductRecord = New CProductTbl(oServer, lbeProductType.Normal, False).NewRecord(lbeRecordState.NewAdd)
+        oProduct.ProductCode = "P1" : oProduct.ProductName = "P1" : oProduct.UnitID = oKg.UnitID
+        Assert.True(oProduct.SubmitExtend(False))
+        Assert.True(NewCacheManager().Synchronize(oServer, oCache, Now.AddMinutes(-1), Now))
+        Assert.True(oCache.OpenRegistry("shop-a"), "the merchant's registration is in the cache")
+
+        Dim oTexts = AnswerMessageBoxes(Sub() Assert.False(oKg.PutToRecycle()))
+        Assert.Contains("kg 正在使用，禁止删除!", String.Join(" ", oTexts))
+        Dim oCacheKg As CUnitTbl.CUnitRecord = New CUnitTbl(oCache).NewRecord(lbeRecordState.Readonly)
+        oCacheKg.UnitID = oKg.UnitID
+        Assert.True(oCacheKg.GetDetail())
+        Assert.Empty(AnswerMessageBoxes(Sub() Assert.True(oCacheKg.PutToRecycle())))
+        Assert.Equal("0", CacheRows(oServer, "select DeleteFlag from Prod_Unit"))
+        Assert.Equal("1", CacheRows(oCache, "select DeleteFlag from Prod_Unit"))
+    End Sub
+
+End Class
