@@ -1,17 +1,26 @@
 ''' <summary>
-''' Starts the example: VIPCardExample.exe [database file]. Creates the database when missing and
-''' the application over it.
+''' Starts the example: VIPCardExample.exe database-file worker-number password. Creates the database when missing
+''' and the application over it, logs the user on (the first start signs the example merchant up with this worker
+''' number and password as its registrant) and shows the main window.
 ''' </summary>
 Public Module Program
+    <STAThread>
     Public Function Main(ByVal args() As String) As Integer
-        Dim sDBFile As String = If(args.Length > 0, args(0), "VIPCard.db3")
-        Dim oApp As New TExampleApplication(sDBFile)
+        If args.Length < 3 Then
+            Console.Error.WriteLine("usage: VIPCardExample.exe database-file worker-number password")
+            Return 1
+        End If
+        Dim oApp As New TExampleApplication(args(0))
         If oApp.DB.HasError() Then
             Console.Error.WriteLine(oApp.DB.Errors(0).Message)
             Return 1
         End If
         oApp.Init()
-        Console.WriteLine("VIPCard database ready: " & IO.Path.GetFullPath(sDBFile))
+        If Not oApp.LogonExample(args(1), args(2)) Then
+            Console.Error.WriteLine(oApp.DB.Errors.LastError.Message)
+            Return 1
+        End If
+        Application.Run(New frmExampleMain(oApp))
         Return 0
     End Function
 End Module

@@ -1,6 +1,9 @@
 Imports System.IO
 Imports lbDataAccessHelper
+Imports lbDataAccessHelper.lbnDataAccess
 Imports VIPCardLibrary
+Imports VIPCardLibrary.HumanResources
+Imports VIPCardLibrary.VIPServer.Registry
 
 ''' <summary>
 ''' The host's concrete application: the library's client application over a SQLite database file,
@@ -14,6 +17,10 @@ Public Class TExampleApplication
     Private ReadOnly m_UR As New lbnUserRight.CRightManager
     Private ReadOnly m_GridOP As New lbnDataAccess.CDataGridViewOperation
     Private m_AppService As TExampleAppService = Nothing
+
+    ''' <summary>The example's merchant (its login account) and the one function it shows.</summary>
+    Public Const C_RegAccountID As String = "example"
+    Public Const C_FuncCoreParameter As Integer = 101
 
     ''' <summary>The client over the database file; eAppType tCacheApplication makes it a cache client.</summary>
     Public Sub New(ByVal sDBFile As String, Optional ByVal eAppType As lbnDataAccess.lbeApplicationType = lbnDataAccess.lbeApplicationType.tClientApplication)
@@ -57,8 +64,30 @@ Public Class TExampleApplication
         Return m_DB.Connect()
     End Function
 
+    ''' <summary>Registers the functions the example shows: the core parameters.</summary>
     Public Overrides Sub Init()
+        m_UR.AddFunc(C_FuncCoreParameter, 0, CFuncTypeList.Normal, "sysCoreParameter", "核心参数")
     End Sub
+
+    ''' <summary>
+    ''' Logs the user on to the example's merchant. The first start, with no registration yet, signs the merchant
+    ''' up as a sign-up leaves it: its registration with this worker number and password and its registrant user
+    ''' (CUserTbl.gCreateTopUser). The trade's licensed functions are not the example's to grant.
+    ''' </summary>
+    Public Function LogonExample(ByVal sWorkerNo As String, ByVal sPassword As String) As Boolean
+        If Not OpenRegistry(C_RegAccountID) Then
+            DB.Errors.Clear()
+            Dim oRegTbl As New CRegistryTbl(Me)
+            oRegTbl.ChangeRegisterID(1)
+            Dim oReg As CRegistryTbl.CRegistryRecord = oRegTbl.NewRecord(lbeRecordState.NewAdd)
+            oReg.RegAccountID = C_RegAccountID
+            oReg.RegWorkNo = sWorkerNo
+            oReg.RegPassword = sPassword
+            If Not oReg.SubmitExtend(False) OrElse Not OpenRegistry(C_RegAccountID) Then Return False
+            CUserTbl.gCreateTopUser(Me, oReg)
+        End If
+        Return Logon(C_RegAccountID, sWorkerNo, sPassword)
+    End Function
 
     Public Overrides Function GetButtonImageList(ByVal e As Enums.lbeButtonImageSizeType) As Object
         Dim nSize As Integer = Choose(e + 1, 16, 32, 48)

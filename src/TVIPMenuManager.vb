@@ -58,7 +58,7 @@ Public Class TVIPMenuManager
                 Dim oFunc As CFunc = aFuncs(I)
                 If oFunc.Visible Then
                     If oFunc.FuncType = CFuncTypeList.Seperator Then 'is seperator
-                        Me.Items.AddSeperator()
+                        oParentMenuItem.Items.AddSeperator()
                     Else
                         oMenuItem = oParentMenuItem.Items.AddMenuItem(oFunc.FuncID, oFunc.GetButtonText, oFunc.SmallIcon)
                         oMenuItem.Tag = oFunc

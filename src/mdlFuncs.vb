@@ -67,7 +67,7 @@ Module mdlFuncs
         For i = 1 To Len(sText)
             sChar = Mid(sText, i, 1)
             ' Asc can return a negative double-byte code, so the absolute value is compared.
-            If Math.Abs(Asc(sChar)) > 255 Then Return True
+            If Math.Abs(AscW(sChar)) > 255 Then Return True
         Next
         Return False
     End Function

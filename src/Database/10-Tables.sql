@@ -744,6 +744,7 @@ create table Sales_MemberGradeInit (
     OpUserID int default 0,
     MemberGradeID int default 0,
     LineNumber smallint default 0,
+    ProductID int default 0,
     MinStoredValueAmount money default 0,
     Note nvarchar(100),
     primary key (RegisterID, MemberGradeID, LineNumber)

@@ -89,6 +89,9 @@ Public Class CGiftTbl
         End If
         Me.FillGrid(oGrid, True)
     End Sub
+    Public Overrides Function OnGetWhereSegment_SelectAll() As String
+        Return MergeWhere_And(MyBase.OnGetWhereSegment_SelectAll(), m_GetSelectAll_WhereSql)
+    End Function
     Public Function GiftIDComboBoxFillItems() As lbDataAccessHelper.lbnDataAccess.TIntKeyValueList
         Dim sSql As String = Me.GetSelectAllSql("GiftID,GiftName")
         Dim dt As System.Data.DataTable = Me.SelectDB.GetDataTable(sSql)

@@ -2,6 +2,7 @@ Imports lbDataAccessHelper.lbnDataAccess
 Imports VIPCardExample
 Imports VIPCardLibrary
 Imports VIPCardLibrary.Cache
+Imports VIPCardLibrary.HumanResources
 Imports VIPCardLibrary.Products
 
 Public Class CacheTests
@@ -65,8 +66,7 @@ Public Class CacheTests
         AddHandler oMgr.SyncResult, Sub(sender, e) oResults(e.TableName) = e.UpdateRecordCount & "/" & e.DeleteRecordCount
         AddHandler oMgr.SyncProgress, Sub(sender, e) If e.TableName = "Prod_Unit" Then oProgress.Add(e.Index & "/" & e.Maximum)
 
-        Dim oKg = CacheUnit(oServer, "kg"), oBox = CacheUnit(oServer, "box")
-        CacheUnit(oServer, "pcs")
+        Dim oBox = CacheUnit(oServer, "kg") : oBox = CacheUnit(oServer, "box") : CacheUnit(oServer, "pcs")
         oServer.DB.ExecSql("update Prod_Unit set LastEditDate='2000-01-01 00:00:00' where UnitName='pcs'")
         Dim dStart As Date = Now.AddMinutes(-1)
         Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
@@ -76,7 +76,8 @@ Public Class CacheTests
 
         ' box renamed, kg deleted long ago (outside the window): only the rename moves
         oBox.UnitName = "carton"
-        Assert.True(oBox.SubmitExtend(False) AndAlso oKg.Delete())
+        Assert.True(oBox.SubmitExtend(False))
+        oServer.DB.ExecSql("delete from Prod_Unit where UnitName='kg'")
         oServer.DB.ExecSql("update Prod_Unit_Tombstone set DeletionDate='2000-01-02 00:00:00'")
         Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
         Assert.Equal("1 kg,2 carton", CacheRows(oCache, "select UnitID, UnitName from Prod_Unit order by UnitID"))
@@ -93,21 +94,78 @@ Public Class CacheTests
     <Fact>
     Public Sub J33_TheCacheAppPutsRowsToTheRecycleBinWithoutVetoes()
         Dim oServer = NewLoggedOnApp(), oCache = NewCacheApp()
-        Dim oKg = CacheUnit(oServer, "kg")
-        Dim oProduct As CProductTbl.CProductRecord = New CProductTbl(oServer, lbeProductType.Normal, False).NewRecord(lbeRecordState.NewAdd)
-        oProduct.ProductCode = "P1" : oProduct.ProductName = "P1" : oProduct.UnitID = oKg.UnitID
-        Assert.True(oProduct.SubmitExtend(False))
+        Dim oType As CWKTypeTbl.CWKTypeTblRecord = New CWKTypeTbl(oServer, False).NewRecord(lbeRecordState.NewAdd)
+        oType.PosiName = "技师"
+        Assert.True(oType.SubmitExtend(False))
+        Dim oMention As CEmployeeConsumeMentionTbl.CEmployeeConsumeMentionRecord = New CEmployeeConsumeMentionTbl(oServer).NewRecord(lbeRecordState.NewAdd)
+        oMention.PosiID = oType.PosiID
+        Assert.True(oMention.SubmitExtend(False))
         Assert.True(NewCacheManager().Synchronize(oServer, oCache, Now.AddMinutes(-1), Now))
-        Assert.True(oCache.OpenRegistry("shop-a"), "the merchant's registration is in the cache")
+        Assert.True(oCache.OpenRegistry("shop-a"), "the merchant's registration came with the cache")
 
-        Dim oTexts = AnswerMessageBoxes(Sub() Assert.False(oKg.PutToRecycle()))
-        Assert.Contains("kg 正在使用，禁止删除!", String.Join(" ", oTexts))
-        Dim oCacheKg As CUnitTbl.CUnitRecord = New CUnitTbl(oCache).NewRecord(lbeRecordState.Readonly)
-        oCacheKg.UnitID = oKg.UnitID
-        Assert.True(oCacheKg.GetDetail())
-        Assert.Empty(AnswerMessageBoxes(Sub() Assert.True(oCacheKg.PutToRecycle())))
-        Assert.Equal("0", CacheRows(oServer, "select DeleteFlag from Prod_Unit"))
-        Assert.Equal("1", CacheRows(oCache, "select DeleteFlag from Prod_Unit"))
+        Assert.False(oType.PutToRecycle())
+        Assert.Equal("职位:技师 正在使用，禁止删除！", oServer.DB.Errors.LastError.Message)
+        Assert.True(New CWKTypeTbl.CWKTypeTblRecord(New CWKTypeTbl(oCache, False), oType.PosiID).PutToRecycle())
+        Assert.Equal("0", CacheRows(oServer, "select DeleteFlag from Human_WKType"))
+        Assert.Equal("1", CacheRows(oCache, "select DeleteFlag from Human_WKType"))
+    End Sub
+
+    ''' <summary>A host's task manager that loads its tasks at once (LoadAutoTasks waits for a new day).</summary>
+    Private Class CTodayAutoTaskManager
+        Inherits AutoTasks.CAutoTaskManager
+        Public Sub New(ByVal oApp As TCommonApplicationLib)
+            MyBase.New(oApp)
+        End Sub
+        Public Sub LoadNow()
+            OnLoadRuleStoredValHistory()
+        End Sub
+    End Class
+
+    ''' <summary>A host's backup task: no zip packer.</summary>
+    Private Class CHostAutoTask
+        Inherits TAutoTaskBase
+        Public Sub New(ByVal oApp As TCommonApplicationLib)
+            MyBase.New(oApp)
+        End Sub
+        Public Overrides Function OnMakeZipBackup(ByVal sSourDBFile As String, ByVal sDestZipFile As String) As Boolean
+            Return False
+        End Function
+        Public Overrides Function OnRestoreZipBackup(ByVal sSourZipFile As String, ByVal sDestDBPath As String, ByVal sDestDBFile As String) As Boolean
+            Return False
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub J31_AutoTasksAreOneItemPerRuleTopUpAndLeaveTheRowsAsTheyAre()
+        Dim oApp = NewLoggedOnApp()
+        Dim oTbl As New VIPCardLibrary.Sales.Order.CRuleStoredValHistoryTbl(oApp)
+        For n As Integer = 1 To 2
+            Dim oRule As VIPCardLibrary.Sales.Order.CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord = oTbl.NewRecord(lbeRecordState.NewAdd)
+            oRule.SeperateDays = 30 : oRule.GiveAmountEveryTime = 10 : oRule.GiveTotalCount = 3 : oRule.GaveCount = n
+            Assert.True(oRule.SubmitExtend(False))
+        Next
+        Dim oSameDay As New AutoTasks.CAutoTaskManager(oApp)
+        oSameDay.LoadAutoTasks()
+        Assert.Equal(0, oSameDay.AutoTaskItems.Count)
+
+        Dim oMgr As New CTodayAutoTaskManager(oApp)
+        oMgr.LoadNow()
+        Assert.Equal(2, oMgr.AutoTaskItems.Count)
+        Dim oItem As AutoTasks.CAutoTaskItemRuleStoreVal = oMgr.AutoTaskItems(0)
+        Assert.Equal(VIPCardLibrary.Enums.lbeAutoTaskType.按规则定时充值, oItem.AutoTaskType)
+        Assert.False(oItem.Completed)
+        Assert.False(oItem.ShouldToExec(Now))
+        Assert.False(oItem.ExecTask())
+        oItem.SetCompleted()
+        Assert.True(oItem.Completed)
+        Assert.Equal("1 0,2 0", CacheRows(oApp, "select GaveCount, Completed from Sales_RuleStoredValHistory order by RuleStoreID"))
+
+        Dim oTime = New CHostAutoTask(oApp).AutoTasksTimeRecord
+        oTime.AutoStoreVal = 1 : oTime.RuleStoreValTime = Today.AddHours(2.5)
+        Assert.True(oTime.SubmitExtend(False))
+        Dim oRead = New CHostAutoTask(oApp).AutoTasksTimeRecord
+        Assert.Equal(1, CInt(oRead.AutoStoreVal))
+        Assert.Equal(Today.AddHours(2.5), oRead.RuleStoreValTime)
     End Sub
 
 End Class

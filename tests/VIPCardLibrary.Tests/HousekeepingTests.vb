@@ -5,6 +5,11 @@ Imports VIPCardLibrary.Products
 
 Public Class HousekeepingTests
 
+    ''' <summary>Each test starts as a host's first application (units ask CProductTbl.DefaultTbl before a delete; gRestoreMaxID keeps its counter table).</summary>
+    Public Sub New()
+        UnbindDefaultTables()
+    End Sub
+
     Private Shared Function AddUnit(ByVal oTbl As CUnitTbl, ByVal sName As String) As CUnitTbl.CUnitRecord
         Dim oRec = CType(oTbl.NewRecord(lbeRecordState.NewAdd), CUnitTbl.CUnitRecord)
         oRec.UnitName = sName

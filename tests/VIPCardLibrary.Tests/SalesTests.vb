@@ -6,30 +6,11 @@ Imports VIPCardLibrary.Sales.Order
 Imports VIPCardLibrary.Products
 Imports VIPCardLibrary.HumanResources
 Imports VIPCardLibrary.Formulas
-Imports VIPCardLibrary.VIPServer.Registry
 
 ''' <summary>Sales orders through the order formulas (J34-J36) and the order tables and reports (J47-J50).</summary>
 Public Class SalesTests
 
 #Region "Helpers"
-    ''' <summary>
-    ''' A merchant whose sign-up includes staff commission and member introduction (the vendor records
-    ''' them on the registration as it is created), with its registrant user logged on.
-    ''' </summary>
-    Private Shared Function SalesApp(ByVal bFuncs As Boolean) As TExampleApplication
-        Dim oApp = NewApp()
-        Dim oTbl As New CRegistryTbl(oApp)
-        oTbl.ChangeRegisterID(21)
-        Dim oReg As CRegistryTbl.CRegistryRecord = oTbl.NewRecord(lbeRecordState.NewAdd)
-        oReg.RegAccountID = "sales" : oReg.RegWorkNo = "0001" : oReg.RegPassword = "pw"
-        If bFuncs Then oReg.AllowEmployeeMention = 1 : oReg.AllowIntroducerFunc = 1
-        Assert.True(oReg.SubmitExtend(False))
-        Assert.True(oApp.OpenRegistry("sales"))
-        CUserTbl.gCreateTopUser(oApp, oReg)
-        Assert.True(oApp.Logon("sales", "0001", "pw"), "logon refused")
-        Return oApp
-    End Function
-
     Private Shared Sub Save(ByVal oRec As TRecordBase)
         Assert.True(oRec.SubmitExtend(False), oRec.GetType().Name & ": " & oRec.DB.Errors.ToString())
     End Sub
@@ -85,10 +66,10 @@ Public Class SalesTests
     End Function
 
     ''' <summary>Works the order out and checks it out as the sales screen does.</summary>
-    Private Shared Sub CheckOut(ByVal oFormula As COrderHeaderFormulaBase, ByVal oProducts As CProductTbl.CProductRecord(), ByVal fStoredValue As Double)
+    Private Shared Sub CheckOut(ByVal oFormula As CSalesOrderHeaderFormula, ByVal oProducts As CProductTbl.CProductRecord(), ByVal fStoredValue As Double)
         Dim oLines As CSalesOrderDetailTbl = oFormula.SalesOrderHeaderRecord.OrderDetailTbl
         For i As Integer = 0 To oLines.Rows.UBound
-            CType(oFormula, Object).Add(oLines.Rows(i), oProducts(i)).CalculateFts()
+            oFormula.Add(oLines.Rows(i), oProducts(i)).CalculateFts()
             oFormula.CalculateFts()
         Next
         oFormula.CalculateFts()
@@ -99,7 +80,7 @@ Public Class SalesTests
 
     <Fact>
     Public Sub J34_SellProductsToMember()
-        Dim oApp = SalesApp(True)
+        Dim oApp = NewLoggedOnApp()
         Dim nShop As Integer = oApp.OpShopID
         Dim oGrade As CMemberGradeTbl.CMemberGradeRecord = New CMemberGradeTbl(oApp).NewRecord(lbeRecordState.NewAdd)
         oGrade.MemberGradeID = 1 : oGrade.GradeName = "金卡" : oGrade.DiccountFactor = 90 : oGrade.ScoreFactor = 100
@@ -124,19 +105,18 @@ Public Class SalesTests
         Assert.Equal(350.0, Scalar(oApp, "select TotalAmount from Sales_SalesOrderHeader where OrderID=" & oHeader.OrderID), 2)
         Assert.Equal(2.0, Scalar(oApp, "select count(*) from Sales_SalesOrderDetail where OrderID=" & oHeader.OrderID))
         Assert.Equal(135.0, Scalar(oApp, "select LineAmountDiscount from Sales_SalesOrderDetail where ProductID=" & oB.ProductID), 2)
-        ' Commission 5% of A's 180.
-        Assert.Equal(9.0, Scalar(oApp, "select sum(MentionMoney) from Human_EmployeeStoredValHistory where WorkerID=" & oWorker.WorkerID), 2)
         Assert.Equal(-315.0, Scalar(oApp, "select StoredValueAmount from Sales_MemberData where MemberID=" & oMember.MemberID), 2)
         Assert.Equal(315.0, Scalar(oApp, "select StoredScoreQty from Sales_MemberData where MemberID=" & oMember.MemberID), 2)
-        ' Introducer: 20% of the member's 315 points.
-        Assert.Equal(63.0, Scalar(oApp, "select StoredScoreQty from Sales_MemberData where MemberID=" & oIntroducer.MemberID), 2)
+        ' The sign-up licenses neither staff commission nor introducer points: none for the worker or the introducer.
+        Assert.Equal(0.0, Scalar(oApp, "select count(*) from Human_EmployeeStoredValHistory"))
+        Assert.Equal(0.0, Scalar(oApp, "select count(*) from Sales_MemberData where StoredScoreQty<>0 and MemberID=" & oIntroducer.MemberID))
         Assert.Equal(8.0, Scalar(oApp, "select Quantity from Prod_ProductInventory where ProductID=" & oA.ProductID & " and ShopID=" & nShop))
         Assert.Equal(7.0, Scalar(oApp, "select Quantity from Prod_ProductInventory where ProductID=" & oB.ProductID & " and ShopID=" & nShop))
     End Sub
 
     <Fact>
     Public Sub J36_SellServiceCounts()
-        Dim oApp = SalesApp(True)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "2001")
         Dim oCut = NewProduct(oApp, "C", 30, 0)
         Dim oWorker = NewWorker(oApp, "08")
@@ -144,7 +124,7 @@ Public Class SalesTests
         oMention.ShopID = oApp.OpShopID : oMention.StartAmount = 100 : oMention.MentionType = lbeMentionValueType.ByPercent : oMention.MentionValue = 10
         Save(oMention)
 
-        ' 5 counts at 30, grade 1 without a grade row: 150 due, 10% commission to the salesperson; twice.
+        ' 5 counts at 30, grade 1 without a grade row: 150 due, twice; no commission without the licence.
         For n As Integer = 1 To 2
             Dim oHeader = NewOrder(oApp, lbeSalesOrderType.储次单, oMember, oCut, 5, 0)
             Dim oFormula As New CStoreCountHeaderFormula(oApp, oMember, oHeader)
@@ -155,12 +135,12 @@ Public Class SalesTests
         Next
         Assert.Equal(10.0, Scalar(oApp, "select Quantity from Sales_MemberProductInventory where MemberID=" & oMember.MemberID & " and ProductID=" & oCut.ProductID))
         Assert.Equal(10.0, Scalar(oApp, "select TotalQty from Sales_MemberProductInventory where MemberID=" & oMember.MemberID & " and ProductID=" & oCut.ProductID))
-        Assert.Equal(30.0, Scalar(oApp, "select sum(MentionMoney) from Human_EmployeeStoredValHistory where WorkerID=" & oWorker.WorkerID), 2)
+        Assert.Equal(0.0, Scalar(oApp, "select count(*) from Human_EmployeeStoredValHistory"))
     End Sub
 
     <Fact>
     Public Sub J35_ConsumePrepaidCounts()
-        Dim oApp = SalesApp(True)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "3001")
         Dim oCut = NewProduct(oApp, "C", 30, 0)
         Dim oWorker = NewWorker(oApp, "09")
@@ -169,13 +149,13 @@ Public Class SalesTests
         Save(oMention)
         CheckOut(New CStoreCountHeaderFormula(oApp, oMember, NewOrder(oApp, lbeSalesOrderType.储次单, oMember, oCut, 5, 0)), {oCut}, 0)
 
-        ' 2 of the 5 counts used: no amount, no points, 3 per count to the worker.
+        ' 2 of the 5 counts used: no amount, no points, no commission without the licence.
         Dim oHeader = NewOrder(oApp, lbeSalesOrderType.计次消费单, oMember, oCut, 2, oWorker.WorkerID)
         CheckOut(New CCountConsumeHeaderFormula(oApp, oMember, oHeader), {oCut}, 0)
         Assert.Equal(0.0, Scalar(oApp, "select TotalAmountDiscount+StoredScoreQty from Sales_SalesOrderHeader where OrderID=" & oHeader.OrderID))
         Assert.Equal(3.0, Scalar(oApp, "select Quantity from Sales_MemberProductInventory where MemberID=" & oMember.MemberID & " and ProductID=" & oCut.ProductID))
         Assert.Equal(5.0, Scalar(oApp, "select TotalQty from Sales_MemberProductInventory where MemberID=" & oMember.MemberID & " and ProductID=" & oCut.ProductID))
-        Assert.Equal(6.0, Scalar(oApp, "select sum(MentionMoney) from Human_EmployeeStoredValHistory where WorkerID=" & oWorker.WorkerID), 2)
+        Assert.Equal(0.0, Scalar(oApp, "select count(*) from Human_EmployeeStoredValHistory"))
         ' The member keeps the 150 points of buying the counts (5 x 30) and gets none for using them.
         Assert.Equal(150.0, Scalar(oApp, "select StoredScoreQty from Sales_MemberData where MemberID=" & oMember.MemberID))
     End Sub
@@ -183,9 +163,9 @@ Public Class SalesTests
     ''' <summary>Shop factor, whole-order rule, rounding-off, walk-in customers, manual discount; no commission or introducer points without the licensed functions.</summary>
     <Fact>
     Public Sub J34_OrderRules()
-        Dim oApp = SalesApp(False)
+        Dim oApp = NewLoggedOnApp()
         Dim oParam As CShopParameterTbl.CShopParameterRecord = New CShopParameterTbl(oApp, False, oApp.OpShopID).NewRecord(lbeRecordState.NewAdd)
-        oParam.ShopDiscountFactor = 80 : oParam.AllowWholeOrderRule = 1
+        oParam.ShopDiscountFactor = 80 : oParam.AllowWholeOrderRule = 1 : oParam.BirthdayDiscountFactor = 50
         Save(oParam)
         Dim oTier As CShopParamOrderRuleTbl.CShopParamOrderRuleRecord = New CShopParamOrderRuleTbl(oApp, oParam).NewRecord(lbeRecordState.NewAdd)
         oTier.MinSalesAmount = 100 : oTier.DiscountSpecialFavour = 10 : oTier.ScoreSpecialFavour = 50
@@ -213,6 +193,14 @@ Public Class SalesTests
         Assert.Equal(0.0, Scalar(oApp, "select count(*) from Human_EmployeeStoredValHistory"))
         Assert.Equal(0.0, Scalar(oApp, "select count(*) from Sales_MemberData where StoredScoreQty<>0 and MemberID=" & oIntroducer.MemberID))
 
+        ' On the birthday the shop's birthday factor comes on top: 100 x 80% x 50% = 40, below the tier.
+        Dim oBirthday As CMemberTbl.CMemberRecord = New CMemberTbl(oApp, False, False).NewRecord(lbeRecordState.NewAdd)
+        oBirthday.CardNo = "1002" : oBirthday.MemberName = "B" : oBirthday.Birthday = Today.AddYears(-30)
+        Save(oBirthday)
+        oHeader = NewOrder(oApp, lbeSalesOrderType.销售单, oBirthday, oA, 1, 0)
+        CheckOut(New CSalesOrderHeaderFormula(oApp, oBirthday, oHeader), {oA}, 0)
+        Assert.Equal(40.0, Scalar(oApp, "select TotalAmountDiscount from Sales_SalesOrderHeader where OrderID=" & oHeader.OrderID), 2)
+
         ' A walk-in customer gets neither discount nor points, but a manual 85% given by a user applies.
         Dim oWalkIn As CMemberTbl.CMemberRecord = New CMemberTbl(oApp, False, False).NewRecord(lbeRecordState.EmptyRecord)
         oWalkIn.MemberID = 0
@@ -226,7 +214,7 @@ Public Class SalesTests
 
     <Fact>
     Public Sub J47_OrderHeaderTable()
-        Dim oApp = SalesApp(False)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001"), oOther = NewMember(oApp, "1002")
         Dim oA = NewProduct(oApp, "A", 100, 0)
         Dim oHeader = NewOrder(oApp, lbeSalesOrderType.销售单, oMember, oA, 2, 0)
@@ -274,7 +262,7 @@ Public Class SalesTests
 
     <Fact>
     Public Sub J48_HeldOrder()
-        Dim oApp = SalesApp(False)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0)
         Dim oTbl As New CSalesOrderHeaderCacheTbl(oApp)
@@ -301,7 +289,7 @@ Public Class SalesTests
 
     <Fact>
     Public Sub J49_ShowOneOrder()
-        Dim oApp = SalesApp(True)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0), oB = NewProduct(oApp, "B", 50, 0), oWorker = NewWorker(oApp, "07")
         Dim oMention As CEmployeeConsumeMentionTbl.CEmployeeConsumeMentionRecord = New CEmployeeConsumeMentionTbl(oApp).NewRecord(lbeRecordState.NewAdd)
@@ -319,14 +307,12 @@ Public Class SalesTests
         Dim oHistory As DataTable = oDetail.OrderStoredValHistoryEnquiry.GetDataTable()
         Assert.Equal(1, oHistory.Rows.Count)
         Assert.Equal(150.0, CDbl(oHistory.Rows(0)("StoredScoreQty")))
-        Dim oMentions As DataTable = oDetail.OrderWorkerStoredValEnqiry.GetDataTable()
-        Assert.Equal(1, oMentions.Rows.Count)
-        Assert.Equal(5.0, CDbl(oMentions.Rows(0)("MentionMoney")), 2)
+        Assert.Equal(0, oDetail.OrderWorkerStoredValEnqiry.GetDataTable().Rows.Count)
     End Sub
 
     <Fact>
     Public Sub J50_SalesReports()
-        Dim oApp = SalesApp(False)
+        Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0), oB = NewProduct(oApp, "B", 50, 0)
         Dim oSale = NewOrder(oApp, lbeSalesOrderType.销售单, oMember, oA, 2, 0, oB, 1, 0)

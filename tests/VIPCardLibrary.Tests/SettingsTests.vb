@@ -3,6 +3,7 @@ Imports VIPCardLibrary
 Imports VIPCardLibrary.Enums
 Imports VIPCardLibrary.Sys
 Imports VIPCardLibrary.Sys.Msg
+Imports VIPCardLibrary.VIPServer.Registry
 Imports VIPCardExample
 
 Public Class SettingsTests
@@ -399,6 +400,162 @@ Public Class SettingsTests
         Assert.True(oShop.GetDetail())
         Assert.Equal(0, oShop.StoredMsgCount)
         Assert.False(oShop.CanSendPhoneMsg())
+    End Sub
+
+    ''' <summary>A reseller's branding as a host gives it: only a name and a title colour of its own.</summary>
+    Private Class SettingsAgentInfo
+        Inherits CAgentInfoBase
+        Public Sub New(ByVal oApp As TCommonApplicationLib)
+            MyBase.New(oApp)
+        End Sub
+        Protected Overrides Function OnLtdSmallIcon() As Drawing.Icon
+            Return Drawing.SystemIcons.Application
+        End Function
+        Protected Overrides Function OnLtdMidIcon() As Drawing.Icon
+            Return Nothing
+        End Function
+        Protected Overrides Function OnLtdBigIcon() As Drawing.Icon
+            Return Nothing
+        End Function
+        Protected Overrides Function OnLtdTitleIcon() As Drawing.Icon
+            Return Nothing
+        End Function
+        Protected Overrides Function OnLoginBackImage() As Drawing.Image
+            Return Nothing
+        End Function
+        Protected Overrides Function OnLoginBackInternetImg() As Drawing.Image
+            Return Nothing
+        End Function
+        Protected Overrides Function OnAgentName() As String
+            Return "代理甲"
+        End Function
+        Protected Overrides Function OnAgentPhoneNo() As String
+            Return Nothing
+        End Function
+        Protected Overrides Function OnAgentURL() As String
+            Return ""
+        End Function
+        Protected Overrides Function OnAgentMidTitle() As String
+            Return ""
+        End Function
+        Protected Overrides Function OnRegAccountNo() As String
+            Return ""
+        End Function
+        Protected Overrides Function OnLtdURLColor() As Drawing.Color
+            Return Drawing.Color.Transparent
+        End Function
+        Protected Overrides Function OnLtdTitleColor() As Drawing.Color
+            Return Drawing.Color.Red
+        End Function
+        Protected Overrides Function OnLtdPhoneNoColor() As Drawing.Color
+            Return Drawing.Color.Transparent
+        End Function
+        Protected Overrides Function OnLtdMidTitleColor() As Drawing.Color
+            Return Drawing.Color.Transparent
+        End Function
+        Protected Overrides Function OnVersionName() As String
+            Return Nothing
+        End Function
+        Public Overrides Function AgentID() As Integer
+            Return 3
+        End Function
+        Public Overrides Function AllowChangeAccountNo() As Boolean
+            Return False
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub J09_J11_EditionFactsAndBranding()
+        Dim oApp = NewLoggedOnApp()
+        With oApp.VersionInfo
+            Assert.Equal(1, .VersionNumber)
+            Assert.True(.TestingVersion)
+            Assert.False(.ShowAllFuncsForTest)
+            Assert.False(.IsSinglePCVersion())                   ' SQL Server, multi-user
+        End With
+        Assert.Equal("会员管理系统 - XX旗舰店( 体验版 )", New CCompanyInfo().GetMainFormCaption())
+
+        Dim oAgent As New SettingsAgentInfo(oApp)
+        Assert.Equal("代理甲", oAgent.AgentName())
+        Assert.Equal("", oAgent.AgentPhoneNo())
+        Assert.Equal("挖掘管理您的财富！", oAgent.AgentMidTitle())
+        Assert.Equal("demoacct1", oAgent.RegAccountNo())
+        Assert.Equal(Drawing.Color.Red, oAgent.LtdTitleColor())
+        Assert.Equal(TVersionInfo.gLtdTitleColor, oAgent.LtdURLColor())
+        Assert.Equal(Drawing.Color.Black, oAgent.LtdPhoneNoColor())
+
+        Dim aFileIDs(1) As Long
+        For i As Integer = 0 To 1
+            Dim oFile As CFileTbl.CFileRecord = New CFileTbl(oApp).NewRecord(lbeRecordState.Added)
+            Using oStream As New IO.MemoryStream()
+                If i = 0 Then
+                    Call New Drawing.Bitmap(8, 2).Save(oStream, Drawing.Imaging.ImageFormat.Png)
+                Else
+                    Drawing.SystemIcons.Application.Save(oStream)
+                End If
+                oFile.FileBody = oStream.ToArray()
+            End Using
+            Assert.True(oFile.SubmitExtend(False))
+            aFileIDs(i) = oFile.FileID
+        Next
+        Dim oLtd As CLtdInfoTbl.CLtdInfoRecord = New CLtdInfoTbl(oApp).NewRecord(lbeRecordState.Added)
+        oLtd.LtdName = "示例科技"
+        oLtd.LogoFileID = aFileIDs(0)
+        oLtd.SmallIconFileID = aFileIDs(1)
+        Assert.True(oLtd.SubmitExtend(False))
+        Dim oLtdBack As CLtdInfoTbl.CLtdInfoRecord = New CLtdInfoTbl(oApp).NewRecord(lbeRecordState.Readonly)
+        Assert.True(oLtdBack.GetDetail())
+        Assert.Equal(New Drawing.Size(8, 2), oLtdBack.GetLogoImage().Size)
+        Assert.Equal(Drawing.SystemIcons.Application.Width, oLtdBack.GetSmallIcon().Width)
+
+        Dim oCompany As CCompanyInfoTable.CCompanyInfoRecord = New CCompanyInfoTable(oApp).NewRecord(lbeRecordState.Added)
+        oCompany.CompanyName = "示例店"
+        oCompany.SmallIcon = New Drawing.Bitmap(16, 16)
+        Assert.True(oCompany.SubmitExtend(False))
+        Dim oCompanyBack As New CCompanyInfoTable.CCompanyInfoRecord(New CCompanyInfoTable(oApp), oCompany.CompanyID)
+        Assert.Equal("示例店", oCompanyBack.CompanyName)
+        Assert.Equal(16, oCompanyBack.SmallIcon.Width)
+        Assert.Null(oCompanyBack.BigIcon)
+        Assert.False(oCompanyBack.Delete())
+        Assert.False(oCompanyBack.PutToRecycle())
+        Assert.Equal(0L, CLng(oApp.DB.GetDataTable("select DeleteFlag from VIP_COMPANYINFO").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub J71_JoinedUnionAndProgramObjects()
+        Dim oApp = NewLoggedOnApp()
+        OpenNewMerchant(oApp, "shop-b", 12)
+        Dim oRegTbl As New CRegistryTbl(oApp)
+        oRegTbl.ChangeRegisterID(12)
+        Dim oReg As CRegistryTbl.CRegistryRecord = oRegTbl.NewRecord(lbeRecordState.Readonly)
+        Assert.True(oReg.GetDetail())
+        Dim oUnion As New CJoinedUnion(oReg)
+        oUnion.AllowOtherJoinMe = 1
+        oUnion.MustShareStoredScore = True
+        oUnion.NoScoreOption = lbeNoScoreOption.积分透支
+        Assert.True(oReg.SubmitExtend(False))
+        Dim oRegBack As CRegistryTbl.CRegistryRecord = oRegTbl.NewTable().NewRecord(lbeRecordState.Readonly)
+        Assert.True(oRegBack.GetDetail())
+        Assert.Equal(1, CInt(oRegBack.AllowOtherJoinMe))
+        Assert.True(New CJoinedUnion(oRegBack).MustShareStoredScore)
+        Assert.False(oRegBack.MustShareStoredValue)
+        Assert.Equal(lbeNoScoreOption.积分透支, oRegBack.NoScoreOption)
+
+        For Each eType As lbeDBObjType In {lbeDBObjType.View, lbeDBObjType.StoreProcedure}
+            Dim oObj As CProgramObjectTbl.CProgramObjectRecord = New CProgramObjectTbl(oApp).NewRecord(lbeRecordState.Added)
+            oObj.ObjectName = "lbv" & eType.ToString()
+            oObj.XType = eType
+            oObj.MSSqlText = "create view lbvX as select 1 as A"
+            Assert.True(oObj.SubmitExtend(False))
+        Next
+        Dim oObjects As New CProgramObjectTbl(oApp)
+        oObjects.LoadFromTable()
+        Assert.Equal(2, oObjects.Rows.Count())
+        Dim oProc As CProgramObjectTbl.CProgramObjectRecord = oObjects.Rows(1)
+        Assert.Equal(lbeDBObjType.Proc, oProc.XType)
+        Assert.Equal(2, oProc.ObjectID)
+        Assert.True(oProc.GetDetail())
+        Assert.Equal("create view lbvX as select 1 as A", oProc.MSSqlText)
     End Sub
 
 End Class

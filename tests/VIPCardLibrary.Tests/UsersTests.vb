@@ -35,6 +35,26 @@ Public Class UsersTests
     End Function
 
     <Fact>
+    Public Sub J71_J58_TopUserGroupAndShopThenLogon()
+        Dim oApp = NewLoggedOnApp("shop-a", 11)
+        With oApp.CurrentUser
+            Assert.Equal("0001", .WorkerNo)
+            Assert.True(.IsRegistryUser() AndAlso .BelongToRegisterGroup())
+            Assert.Equal(Enums.lbeUserGroupType.注册人, .CurrentGroup.GroupType)
+            Assert.Equal("", .LoginUserWhereSegment("a"))
+        End With
+        Assert.Equal(1, oApp.OpShopID)
+        Assert.Equal(1, oApp.ShopOwnerUserID)
+        Assert.Equal(1L, CLng(UsersScalar(oApp, "select count(*) from Sales_Shop where RegisterID=11 and ShopID=1 and ShopOwnerUserID=1")))
+        Assert.Equal(1L, CLng(UsersScalar(oApp, "select count(*) from Sys_LoginHistory where RegisterID=11 and UserID=1 and LoginTime is not null")))
+        Assert.False(oApp.Logon("shop-a", "0001", "wrong"))
+        Assert.Null(oApp.CurrentUser)
+        Assert.False(oApp.Logon("shop-a", "9999", "pw-shop-a"))
+        Assert.False(oApp.Logon("nobody", "0001", "pw-shop-a"))
+        Assert.True(oApp.Logon("shop-a", "0001", "pw-shop-a"))
+    End Sub
+
+    <Fact>
     Public Sub J71_RegistrationAccountUniqueAndDeletableOnlyWhileNew()
         Dim oApp = NewApp()
         Dim oReg = OpenNewMerchant(oApp, "shop-a", 11)
@@ -274,39 +294,20 @@ Public Class UsersTests
     Public Sub J72_UDiskKeysAreKeptPerDriveSerial()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUDiskKeyTbl(oApp)
+        Dim oStored As New List(Of Boolean)
         For Each sKey As String In {"U-1", "U-2", "U-1"}
             Dim oKey As CUDiskKeyTbl.CUDiskKeyRecord = oTbl.NewRecord(lbeRecordState.NewAdd)
             oKey.UKey = sKey
             oKey.SoftwareKey = "soft-" & sKey
             oKey.StartDate = #1/1/2024#
             oKey.CutOffDate = #12/31/2024#
-            Assert.Equal(sKey = "U-2" OrElse oTbl.Rows.Count = 0, oKey.SubmitExtend(False))
-            If oTbl.Rows.Count = 0 Then oTbl.Rows.AddObject(oKey)
+            oStored.Add(oKey.SubmitExtend(False))
         Next
+        Assert.Equal({True, True, False}, oStored)
         oTbl.LoadFromTable()
         Assert.Equal(2, oTbl.Rows.Count)
         Dim oFirst As CUDiskKeyTbl.CUDiskKeyRecord = Enumerable.Range(0, 2).Select(Function(i) CType(oTbl.Rows(i), CUDiskKeyTbl.CUDiskKeyRecord)).Single(Function(r) r.UKey = "U-1")
         Assert.Equal({"soft-U-1", "2024-12-31"}, {oFirst.SoftwareKey, oFirst.CutOffDate.ToString("yyyy-MM-dd")})
-    End Sub
-
-    <Fact>
-    Public Sub J71_J58_TopUserGroupAndShopThenLogon()
-        Dim oApp = NewLoggedOnApp("shop-a", 11)
-        With oApp.CurrentUser
-            Assert.Equal("0001", .WorkerNo)
-            Assert.True(.IsRegistryUser() AndAlso .BelongToRegisterGroup())
-            Assert.Equal(Enums.lbeUserGroupType.注册人, .CurrentGroup.GroupType)
-            Assert.Equal("", .LoginUserWhereSegment("a"))
-        End With
-        Assert.Equal(1, oApp.OpShopID)
-        Assert.Equal(1, oApp.ShopOwnerUserID)
-        Assert.Equal(1L, CLng(UsersScalar(oApp, "select count(*) from Sales_Shop where RegisterID=11 and ShopID=1 and ShopOwnerUserID=1")))
-        Assert.Equal(1L, CLng(UsersScalar(oApp, "select count(*) from Sys_LoginHistory where RegisterID=11 and UserID=1 and LoginTime is not null")))
-        Assert.False(oApp.Logon("shop-a", "0001", "wrong"))
-        Assert.Null(oApp.CurrentUser)
-        Assert.False(oApp.Logon("shop-a", "9999", "pw-shop-a"))
-        Assert.False(oApp.Logon("nobody", "0001", "pw-shop-a"))
-        Assert.True(oApp.Logon("shop-a", "0001", "pw-shop-a"))
     End Sub
 
 End Class

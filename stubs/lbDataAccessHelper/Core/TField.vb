@@ -137,6 +137,8 @@ Namespace lbDataAccessHelper.lbnDataAccess
         End Function
 
         Protected Overrides Function NormalizeValue(ByVal v As Object) As Object
+            ' An image column holds an Image: stored bytes are read back as one.
+            If IsImage() AndAlso TypeOf v Is Byte() AndAlso CType(v, Byte()).Length > 0 Then Return Drawing.Image.FromStream(New IO.MemoryStream(CType(v, Byte())))
             If IsBinary() Then Return If(TypeOf v Is DBNull, Nothing, v)
             If IsNumeric() Then Return ToNumber(v)
             If m_DataCategory = MyDataCategory.DateTimeData Then Return ToDate(v)

@@ -164,6 +164,12 @@ Namespace lbDataAccessHelper.lbnDB
             If TypeOf v Is Decimal AndAlso Math.Abs(CDec(v)) > 9007199254740992D AndAlso Math.Abs(CDec(v)) <= Long.MaxValue AndAlso Decimal.Truncate(CDec(v)) = CDec(v) Then Return CLng(v)
             If TypeOf v Is Single OrElse TypeOf v Is Decimal Then Return CDbl(CDec(v))
             If TypeOf v Is Char Then Return CStr(v)
+            If TypeOf v Is Drawing.Image Then
+                Using oStream As New MemoryStream()
+                    CType(v, Drawing.Image).Save(oStream, Drawing.Imaging.ImageFormat.Png)
+                    Return oStream.ToArray()
+                End Using
+            End If
             If TypeOf v Is String AndAlso nSize > 0 AndAlso CStr(v).Length > nSize Then Return CStr(v).Substring(0, nSize)
             Return v
         End Function

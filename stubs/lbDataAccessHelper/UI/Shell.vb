@@ -7,13 +7,17 @@ Namespace lbDataAccessHelper.lbnUtilities
         End Sub
 
         ''' <summary>
-        ''' Opens a file or URL with the program the system associates with it (ShellExecute on Windows; Mono hands it
-        ''' to xdg-open). Returns False when nothing could open it.
+        ''' Opens a file or URL with the program the system associates with it: ShellExecute on Windows, xdg-open
+        ''' elsewhere (Mono's shell execute does not reach it for a URL). Returns False when nothing could open it.
         ''' </summary>
         Public Shared Function OpenFile(ByVal sPathOrUrl As String) As Boolean
             If String.IsNullOrEmpty(sPathOrUrl) Then Return False
             Try
-                System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(sPathOrUrl) With {.UseShellExecute = True})
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("xdg-open", """" & sPathOrUrl & """") With {.UseShellExecute = False})
+                Else
+                    System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(sPathOrUrl) With {.UseShellExecute = True})
+                End If
                 Return True
             Catch ex As Exception
                 Return False
