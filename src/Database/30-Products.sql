@@ -84,63 +84,26 @@ GO
 -- products of time frames.
 create table Purch_OrderDetail (
     RegisterID int default 0,
-    DeleteFlag int default 0,
-    Insert_Date datetime,
-    Modify_Date datetime,
-    OpUserID int default 0,
-    PurchaseOrderID int default 0,
-    LineNumber int default 0,
-    ProductID int default 0,
-    QtyOrdered float default 0,
-    UnitPrice money default 0,
-    LineTotal money default 0,
-    primary key (RegisterID, PurchaseOrderID, LineNumber)
+    ProductID int default 0
 );
 GO
 create table Prod_WorkOrder (
     RegisterID int default 0,
-    DeleteFlag int default 0,
-    Insert_Date datetime,
-    Modify_Date datetime,
-    OpUserID int default 0,
-    WorkOrderID int default 0,
-    ProductID int default 0,
-    primary key (RegisterID, WorkOrderID)
+    ProductID int default 0
 );
 GO
 create table Prod_WorkOrderRouting (
     RegisterID int default 0,
-    DeleteFlag int default 0,
-    Insert_Date datetime,
-    Modify_Date datetime,
-    OpUserID int default 0,
-    WorkOrderID int default 0,
-    ProductID int default 0,
-    LineNumber int default 0,
-    primary key (RegisterID, WorkOrderID, ProductID, LineNumber)
+    ProductID int default 0
 );
 GO
 create table Prod_TransactionHistory (
     RegisterID int default 0,
-    DeleteFlag int default 0,
-    Insert_Date datetime,
-    Modify_Date datetime,
-    OpUserID int default 0,
-    TransactionID bigint default 0,
-    ProductID int default 0,
-    ShopID int default 0,
-    Quantity float default 0,
-    primary key (RegisterID, TransactionID)
+    ProductID int default 0
 );
 GO
 create table VIP_TimeFrame_Product (
     RegisterID int default 0,
-    DeleteFlag int default 0,
-    Insert_Date datetime,
-    Modify_Date datetime,
-    OpUserID int default 0,
-    TimeFrameID int default 0,
-    ProductID int default 0,
-    primary key (RegisterID, TimeFrameID, ProductID)
+    ProductID int default 0
 );
 GO
