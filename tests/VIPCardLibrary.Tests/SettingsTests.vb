@@ -540,6 +540,17 @@ Public Class SettingsTests
         Assert.True(New CJoinedUnion(oRegBack).MustShareStoredScore)
         Assert.False(oRegBack.MustShareStoredValue)
         Assert.Equal(lbeNoScoreOption.积分透支, oRegBack.NoScoreOption)
+        ' The client's copy keeps the login columns only.
+        Dim oClient As New CRegistryClientTbl(oApp)
+        oClient.ChangeRegisterID(12)
+        Dim oCli As CRegistryTbl.CRegistryRecord = oClient.NewRecord(lbeRecordState.Readonly)
+        Assert.True(oCli.GetDetail())
+        Assert.Equal("shop-b", oCli.RegAccountID)
+        oCli.CompanyName = "B店"
+        Assert.True(oCli.SubmitExtend(False))
+        Assert.True(oRegBack.GetDetail())
+        Assert.Equal("B店", oRegBack.CompanyName)
+        Assert.True(New CJoinedUnion(oRegBack).MustShareStoredScore)
 
         For Each eType As lbeDBObjType In {lbeDBObjType.View, lbeDBObjType.StoreProcedure}
             Dim oObj As CProgramObjectTbl.CProgramObjectRecord = New CProgramObjectTbl(oApp).NewRecord(lbeRecordState.Added)

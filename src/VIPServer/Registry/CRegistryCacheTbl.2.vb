@@ -88,6 +88,30 @@ Public Class CRegistryTbl
         Public Sub New(ByVal oTable As TTableBase)
             MyBase.New(oTable)
         End Sub
+        ''' <summary>
+        ''' CRegistryClientTbl keeps only the login columns of VIP_Registry: with that layout only those
+        ''' are moved; with the whole registry layout, all of them.
+        ''' </summary>
+        Public Overrides Sub SyncWithFields(ByVal bRecordToField As Boolean)
+            If Table.Fields.ContainsKey("ProfessionID") Then
+                MyBase.SyncWithFields(bRecordToField)
+                Return
+            End If
+            With Table.Fields
+                If bRecordToField Then
+                    .Item("RegisterID").Value = RegisterID
+                    .Item("RegAccountID").Value = RegAccountID : .Item("RegWorkNo").Value = RegWorkNo
+                    .Item("RegPassword").Value = RegPassword : .Item("CompanyName").Value = CompanyName
+                    .Item("ContactPerson").Value = ContactPerson : .Item("RegDate").Value = RegDate
+                    .Item("Cut_Off_Date").Value = Cut_Off_Date
+                Else
+                    RegAccountID = .Item("RegAccountID").Value : RegWorkNo = .Item("RegWorkNo").Value
+                    RegPassword = .Item("RegPassword").Value : CompanyName = .Item("CompanyName").Value
+                    ContactPerson = .Item("ContactPerson").Value : RegDate = .Item("RegDate").Value
+                    Cut_Off_Date = .Item("Cut_Off_Date").Value
+                End If
+            End With
+        End Sub
     End Class
 End Class
 End Namespace
