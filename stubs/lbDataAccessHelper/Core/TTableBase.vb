@@ -328,18 +328,23 @@ Namespace lbDataAccessHelper.lbnDataAccess
             Return Nothing
         End Function
         Public Sub PickOutOverdueAndNewFields(ByVal oGridFields As TIntKeyValueList, ByRef oOverdue As TIntKeyValueList, ByRef oNew As TIntKeyValueList) Implements IEnquiryNavigate.PickOutOverdueAndNewFields
+            PickOutFields(oGridFields, AddressOf Fields.ContainsKey, Enumerable.Range(0, Fields.Count()).Select(Function(i) Fields(i)), oOverdue, oNew)
+        End Sub
+        ''' <summary>
+        ''' Compares a grid's saved columns with fields: oOverdue gets the names the fields no longer have,
+        ''' oNew the shown fields the grid lacks (keys 1, 2, ...). Tables and enquiries share it.
+        ''' </summary>
+        Friend Shared Sub PickOutFields(ByVal oGridFields As TIntKeyValueList, ByVal oHas As Func(Of String, Boolean), ByVal oFields As IEnumerable(Of TField), ByRef oOverdue As TIntKeyValueList, ByRef oNew As TIntKeyValueList)
             oOverdue = New TIntKeyValueList()
             oNew = New TIntKeyValueList()
             Dim oInGrid As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For i As Integer = 0 To oGridFields.UBound
                 Dim sName As String = oGridFields(i).Value
                 oInGrid.Add(sName)
-                If Not Fields.ContainsKey(sName) Then oOverdue.Add(oOverdue.Count() + 1, sName)
+                If Not oHas(sName) Then oOverdue.Add(oOverdue.Count() + 1, sName)
             Next
-            For i As Integer = 0 To Fields.UBound
-                With Fields(i)
-                    If .ShowInGrid AndAlso Not oInGrid.Contains(.Name) Then oNew.Add(oNew.Count() + 1, .Name)
-                End With
+            For Each oField As TField In oFields
+                If oField.ShowInGrid AndAlso Not oInGrid.Contains(oField.Name) Then oNew.Add(oNew.Count() + 1, oField.Name)
             Next
         End Sub
         Public Sub AdjustFieldShowPosition(ByVal oPositions As TIntKeyValueList) Implements IEnquiryNavigate.AdjustFieldShowPosition

@@ -118,22 +118,9 @@ Namespace lbDataAccessHelper.lbnDataAccess
             m_Items = oNew
         End Sub
 
-        ''' <summary>
-        ''' Compares the grid's saved columns with the enquiry: oOverdue gets the names the enquiry no
-        ''' longer has, oNew the shown fields the grid lacks (keys 1, 2, ...).
-        ''' </summary>
+        ''' <summary>The grid's saved columns against the enquiry's fields (see TTableBase.PickOutFields).</summary>
         Public Sub PickOutOverdueAndNewFields(ByVal oGridFields As TIntKeyValueList, ByRef oOverdue As TIntKeyValueList, ByRef oNew As TIntKeyValueList)
-            oOverdue = New TIntKeyValueList()
-            oNew = New TIntKeyValueList()
-            Dim oInGrid As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-            For i As Integer = 0 To oGridFields.UBound
-                Dim sName As String = oGridFields(i).Value
-                oInGrid.Add(sName)
-                If Not ContainsKey(sName) Then oOverdue.Add(oOverdue.Count() + 1, sName)
-            Next
-            For Each oField As TField In m_Items
-                If oField.ShowInGrid AndAlso Not oInGrid.Contains(oField.Name) Then oNew.Add(oNew.Count() + 1, oField.Name)
-            Next
+            TTableBase.PickOutFields(oGridFields, AddressOf ContainsKey, m_Items, oOverdue, oNew)
         End Sub
     End Class
 
