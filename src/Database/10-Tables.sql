@@ -1864,6 +1864,8 @@ create table VIP_ClientProfession (
     FuncIDList ntext,
     ProfessionState tinyint default 0,
     FormTitleRightPrefix nvarchar(35),
+    AllowOtherJoinMe tinyint default 0,
+    MaxJoinedMeCount int default 0,
     Insert_Date datetime,
     Modify_Date datetime,
     primary key (RegisterID)

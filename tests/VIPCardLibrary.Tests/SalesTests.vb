@@ -260,6 +260,24 @@ Public Class SalesTests
         Assert.False(CSalesOrderHeaderTbl.gCheckExistOfMemberID(oApp, oMember.MemberID))
     End Sub
 
+    ''' <summary>Two orders of one day keep their own 16-digit numbers, and each is found again by it.</summary>
+    <Fact>
+    Public Sub J47_OrderNumbersOfOneDay()
+        Dim oApp = NewLoggedOnApp()
+        Dim oM1 = NewMember(oApp, "1001"), oM2 = NewMember(oApp, "1002")
+        Dim oA = NewProduct(oApp, "A", 80, 0), oB = NewProduct(oApp, "B", 30, 0)
+        Dim oFirst = NewOrder(oApp, lbeSalesOrderType.销售单, oM1, oA, 3, 0, oB, 2, 0)
+        CheckOut(New CSalesOrderHeaderFormula(oApp, oM1, oFirst), {oA, oB}, 0)
+        Dim oSecond = NewOrder(oApp, lbeSalesOrderType.销售单, oM2, oB, 1, 0)
+        CheckOut(New CSalesOrderHeaderFormula(oApp, oM2, oSecond), {oB}, 0)
+
+        For Each oOrder In {oFirst, oSecond}
+            Assert.True(oOrder.OrderNumber > 999999999999999L)
+            Assert.Equal(CDbl(oOrder.OrderNumber), Scalar(oApp, "select OrderNumber from Sales_SalesOrderHeader where OrderID=" & oOrder.OrderID))
+            Assert.Equal(oOrder.OrderID, Scalar(oApp, "select OrderID from Sales_SalesOrderHeader where OrderNumber=" & oApp.DB.AddC(CDec(oOrder.OrderNumber))))
+        Next
+    End Sub
+
     <Fact>
     Public Sub J48_HeldOrder()
         Dim oApp = NewLoggedOnApp()

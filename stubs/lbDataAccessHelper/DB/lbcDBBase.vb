@@ -160,8 +160,8 @@ Namespace lbDataAccessHelper.lbnDB
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Date Then Return CDate(v).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
             If TypeOf v Is [Enum] Then Return Convert.ToInt64(v)
-            ' A whole number beyond a double's 53 bits (a 64-bit ID) stays exact.
-            If TypeOf v Is Decimal AndAlso Math.Abs(CDec(v)) > 9007199254740992D AndAlso Math.Abs(CDec(v)) <= Long.MaxValue AndAlso Decimal.Truncate(CDec(v)) = CDec(v) Then Return CLng(v)
+            ' A whole number within a Long (a 16-digit order number, a 64-bit ID) stays exact.
+            If TypeOf v Is Decimal AndAlso Math.Abs(CDec(v)) <= Long.MaxValue AndAlso Decimal.Truncate(CDec(v)) = CDec(v) Then Return CLng(v)
             If TypeOf v Is Single OrElse TypeOf v Is Decimal Then Return CDbl(CDec(v))
             If TypeOf v Is Char Then Return CStr(v)
             If TypeOf v Is Drawing.Image Then
