@@ -128,13 +128,13 @@ Namespace Formulas
                         .StoredScoreReasonID = IIf(fChangedData >= 0, _
                                                     lbeShopStoredScoreReason.上级店面增加积分, _
                                                     lbeShopStoredScoreReason.上级店面减少积分)
-                        .RefReasonID = lbeStoredValReasonID.店面充短信
+                        .RefReasonID = lbeStoredValReasonID.店面充积分
                     Case lbeShopDataType.Message
                         .StoredMsgCount = fChangedData
                         .StoredMsgReasonID = IIf(fChangedData >= 0, _
                                                     lbeShopStoredMsgReason.上级店面增加短信, _
                                                     lbeShopStoredMsgReason.上级店面减少短信)
-                        .RefReasonID = lbeStoredValReasonID.店面充积分
+                        .RefReasonID = lbeStoredValReasonID.店面充短信
                 End Select
                 .StoredType = lbeShopStoredType.TranslateData
                 .Note = OrderNote

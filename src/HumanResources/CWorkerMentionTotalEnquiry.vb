@@ -246,7 +246,7 @@ Namespace HumanResources
             Dim sWhereSaleType As String = SalesOrderTypeMgr.GetOrderTypeWhere("b")
             ' Only rows with non-zero commission are listed. Negative amounts, such as those from
             ' returns, are kept.
-            Dim sWhere As String = MainTable.MergeWhere_And(MainTable.GetWhereSegment_SelectAll(), sWhereSaleType & "a.MentionMoney<>0")
+            Dim sWhere As String = MainTable.MergeWhere_And(MainTable.GetWhereSegment_SelectAll(), MainTable.MergeWhere_And(sWhereSaleType, "a.MentionMoney<>0"))
             Return MainTable.MergeWhere_And(sWhere, Me.UserFilterWhere)
         End Function
         ' 第四段SQL: 排序:

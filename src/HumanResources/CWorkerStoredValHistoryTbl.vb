@@ -50,6 +50,8 @@ Public Class CWorkerStoredValHistoryTbl
             oField.MinLtd.Value = 1
 
             oField = .AddNumericField("OrderID", "OrderID", MyNumericDataType.Int, 0, 0) '订单ID
+            ' Lines are numbered per order: the key is (OrderID, StoredID).
+            oField.IsPrimaryKey = True
             oField.IsAllowNull = False
             ' An order must be given; IDs below 1 are rejected.
             oField.MinLtd.Value = 1

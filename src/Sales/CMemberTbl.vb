@@ -45,10 +45,10 @@ Public Class CMemberTbl
             oField = .AddNumericField("BirthdayCalc", "BirthdayCalc", MyNumericDataType.Integer, 0, 0)
             oField.ShowInGrid = False
             oField.Hidden = True
-            ' Days from today to this year's birthday; negative once it has passed.
+            ' Days from today to the next birthday: next year's once this year's has passed.
             oField = .AddFormulaField("BirthdayDays", "距生日天数", _
-                "DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()), Birthday)) as BirthdayDays", _
-                "DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()), Birthday)) as BirthdayDays")
+                "DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()) + case when DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()), Birthday)) < 0 then 1 else 0 end, Birthday)) as BirthdayDays", _
+                "DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()) + case when DateDiff(Day, getdate(), DateAdd(Year, DateDiff(Year, Birthday, getdate()), Birthday)) < 0 then 1 else 0 end, Birthday)) as BirthdayDays")
             oField.ShowInGrid = False
             oField = .AddTextField("MobilePhoneNo", "手机号码", 15)
             oField = .AddDateTimeField("RegisterDate", "登记日期", False)

@@ -157,6 +157,23 @@ Public Class MembersTests
         Assert.Equal(1, New CGiftExgGiftCountEnquiry(New CMemberExchangeGiftTbl(oApp, False)).GetRecordCount())
     End Sub
 
+    ''' <summary>Days to a birthday count to the next one: next year's once this year's has passed.</summary>
+    <Fact>
+    Public Sub J51_BirthdayDaysCountToTheNextBirthday()
+        Dim oApp = NewLoggedOnApp()
+        For Each d In {Today.AddDays(5), Today.AddDays(-1)}
+            Dim oM = MbrAdd(oApp, Format(d, "MMdd"))
+            oM.Birthday = DateSerial(1992, d.Month, d.Day)
+            Assert.True(oM.SubmitExtend(False))
+        Next
+        Dim oMain As New CMemberMainEnquiry(New CMemberTbl(oApp, False, False))
+        oMain.SetBirthdayUserFilter(0, 7)
+        Assert.Equal(Format(Today.AddDays(5), "MMdd"), CStr(oMain.GetDataTable().Rows.Cast(Of DataRow)().Single()("CardNo")))
+        Dim nDays As Integer = (Today.AddDays(-1).AddYears(1) - Today).Days
+        oMain.SetBirthdayUserFilter(nDays, nDays)
+        Assert.Equal(Format(Today.AddDays(-1), "MMdd"), CStr(oMain.GetDataTable().Rows.Cast(Of DataRow)().Single()("CardNo")))
+    End Sub
+
     <Fact>
     Public Sub J52_BirthdayWindowOverTheView()
         Dim oApp = NewLoggedOnApp()

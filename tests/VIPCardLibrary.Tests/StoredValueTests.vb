@@ -284,6 +284,15 @@ Public Class StoredValueTests
         ' Giving back 100: the child 200, the parent 800.
         Assert.True(SvShopChange(New CShopTranlateDataFormula(SvShopData(oApp, 2), SvShopData(oApp, 1), lbeShopDataType.StoredValue, lbeShopDataOpType.Decrease), 100))
         Assert.Equal({200.0F, 800.0F}, {SvShopData(oApp, 2).StoredValueAmount, SvShopData(oApp, 1).StoredValueAmount})
+
+        ' Points and messages move the same way, the child's entry tagged with the kind moved.
+        For Each eType In {lbeShopDataType.Score, lbeShopDataType.Message}
+            Assert.True(SvShopChange(New CShopChangeDataFormula(SvShopData(oApp, 1), eType, lbeShopDataOpType.Increase), 100))
+            Dim oMoveData As New CShopTranlateDataFormula(SvShopData(oApp, 2), SvShopData(oApp, 1), eType, lbeShopDataOpType.Increase)
+            Assert.True(SvShopChange(oMoveData, 40))
+            Assert.Equal(CDbl(If(eType = lbeShopDataType.Score, lbeStoredValReasonID.店面充积分, lbeStoredValReasonID.店面充短信)),
+                         SvScalar(oApp, "select RefReasonID from Sales_ShopStoredValHistory where ShopID=2 and RefOrderID=" & oMoveData.SalesOrderHeaderRecord.OrderID))
+        Next
     End Sub
 
     <Fact>
@@ -363,6 +372,7 @@ Public Class StoredValueTests
         oInv.UpdateCoreData(10)
         Dim sStock As String = "select Quantity from Prod_ProductInventory where ProductID=" & oProduct.ProductID
         Dim sCounts As String = "select Quantity from Sales_MemberProductInventory where MemberID=" & oMember.MemberID
+        Dim sTotal As String = "select TotalQty from Sales_MemberProductInventory where MemberID=" & oMember.MemberID
 
         ' A sale of 2 (stock 8), 5 counts stored, 2 of them used (3 left).
         Dim nSale As Long = SvSell(oApp, lbeSalesOrderType.销售单, oMember, oProduct, 2)
@@ -373,12 +383,13 @@ Public Class StoredValueTests
         ' Paid 60 from the card; 60 points for the sale and 150 for the counts bought.
         Assert.Equal({-60.0F, 210.0F}, {oData.StoredValueAmount, oData.StoredScoreQty})
 
-        ' Each undone: the stock back to 10, the used counts back (5), the stored counts gone (0).
+        ' Each undone: the stock back to 10, the used counts back (5) with the lifetime total
+        ' unchanged (5), the stored counts gone with their total (0).
         Assert.True(New Formulas.Undo.CUndoNormalSalesOrder(oApp, nSale).ExecUndo())
         Assert.True(New Formulas.Undo.CUndoCountConsumeOrder(oApp, nUse).ExecUndo())
-        Assert.Equal({10.0, 5.0}, {SvScalar(oApp, sStock), SvScalar(oApp, sCounts)})
+        Assert.Equal({10.0, 5.0, 5.0}, {SvScalar(oApp, sStock), SvScalar(oApp, sCounts), SvScalar(oApp, sTotal)})
         Assert.True(New Formulas.Undo.CUndoStoreCountOrder(oApp, nStore).ExecUndo())
-        Assert.Equal(0.0, SvScalar(oApp, sCounts))
+        Assert.Equal({0.0, 0.0}, {SvScalar(oApp, sCounts), SvScalar(oApp, sTotal)})
         oData = SvData(oApp, oMember.MemberID)
         Assert.Equal({0.0F, 0.0F}, {oData.StoredValueAmount, oData.StoredScoreQty})
     End Sub

@@ -79,6 +79,7 @@ Public Class UsersTests
         Dim oProf As CClientProfessionTbl.CClientProfessionRecord = New CClientProfessionTbl(oApp).NewRecord(lbeRecordState.NewAdd)
         oProf.SetRights(New Dictionary(Of Integer, Integer) From {{101, 101}, {102, 102}})
         Assert.True(oProf.SubmitExtend(False))
+        Assert.Equal(1, New CClientProfessionTbl(oApp).LoadFromTable())
         Dim oGroup As CUGroupTbl.CUGroupRecord = New CUGroupTbl(oApp, False).NewRecord(lbeRecordState.NewAdd)
         oGroup.GroupName = "cashiers"
         oGroup.GroupType = Enums.lbeUserGroupType.用户创建
@@ -196,10 +197,12 @@ Public Class UsersTests
         Assert.Equal(1.0F, oRates.Find(300).MentionValue)
 
         ' order 7: W2 (WorkerID 1) 100 -> 10, W1 (WorkerID 2) 50 -> 5; order 8: WorkerID 1 200 -> 20, WorkerID 2 80 -> 0
+        Dim oFirstLine As CWorkerStoredValHistoryTbl.CWorkerStoredValHistoryRecord = Nothing
         For Each oOrder In {New With {.ID = 7L, .Lines = {1, 100, 10, 2, 50, 5}}, New With {.ID = 8L, .Lines = {1, 200, 20, 2, 80, 0}}}
             Dim oHeader As Sales.Order.CSalesOrderHeaderTbl.CSalesOrderHeaderRecord = New Sales.Order.CSalesOrderHeaderTbl(oApp, False, Enums.lbeSalesOrderType.规则储值单).NewRecord(lbeRecordState.NewAdd)
             oHeader.OrderID = oOrder.ID
             oHeader.OrderDate = #3/5/2024 10:00:00 AM#
+            Assert.True(oHeader.SubmitExtend(False))
             Dim oHistory As New CWorkerStoredValHistoryTbl(oApp, oHeader)
             For i As Integer = 0 To 3 Step 3
                 Dim oLine As CWorkerStoredValHistoryTbl.CWorkerStoredValHistoryRecord = oHistory.NewRecord(lbeRecordState.Added)
@@ -210,6 +213,7 @@ Public Class UsersTests
                 oHistory.Rows.AddObject(oLine)
             Next
             oHistory.SetLineNumbers()
+            If oFirstLine Is Nothing Then oFirstLine = oHistory.Rows(0)
             For i As Integer = 0 To oHistory.Rows.UBound
                 Assert.True(CType(oHistory.Rows(i), CWorkerStoredValHistoryTbl.CWorkerStoredValHistoryRecord).SubmitExtend(False), oApp.DB.Errors.LastError?.Message)
             Next
@@ -225,6 +229,14 @@ Public Class UsersTests
         Assert.Equal("1:1:300:30,1:2:50:5", String.Join(",", dtTotals.Rows.Cast(Of DataRow)().Select(Function(r) r("ShopID") & ":" & r("WorkerID") & ":" & r("LineAmountDiscount") & ":" & r("MentionMoney"))))
         Dim dtOrder As DataTable = New COrderWorkerStoredValEnqiry(New CWorkerStoredValHistoryTblEx(oApp), 7).GetDataTable()
         Assert.Equal("W1:name W1:5,W2:name W2:10", String.Join(",", dtOrder.Rows.Cast(Of DataRow)().Select(Function(r) r("WorkerNo") & ":" & r("WorkerName") & ":" & r("MentionMoney"))))
+
+        ' The orders' lines with commission, once the order types are chosen.
+        Dim oHeaderEnq As New CWorkerMentionHeaderEnquiry(New CWorkerStoredValHistoryTblEx(oApp))
+        oHeaderEnq.AddMentionOrderTypes_All()
+        Assert.Equal(3, oHeaderEnq.GetDataTable().Rows.Count)
+        ' Line 1 of order 7 to the recycle bin: line 1 of order 8 stays.
+        Assert.True(oFirstLine.PutToRecycle())
+        Assert.Equal("7:1", String.Join(",", oApp.DB.GetDataTable("select OrderID, StoredID from Human_EmployeeStoredValHistory where DeleteFlag=1").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1))))
     End Sub
 
     ''' <summary>A server host as one derives it: the library's server application over the test database.</summary>

@@ -148,12 +148,14 @@ Namespace Formulas.Undo
                         If oMemberInventoryTbl Is Nothing Then oMemberInventoryTbl = New CMemberProductInventoryTbl(m_App, m_MemberRecord)
                         Dim oInventoryRecord As CMemberProductInventoryTbl.CMemberProductInventoryRecord = oMemberInventoryTbl.NewRecord(lbeRecordState.EmptyRecord)
                         oInventoryRecord.ProductID = oDetailRecord.ProductID
-                        If m_RefSalesOrderHeaderRecord.StoredOrderType = lbeSalesOrderType.计次消费单 Then
-                            oInventoryRecord.IncreaseData.StoredValueAmount = fQty
-                            oInventoryRecord.UpdateCoreData()
-                        ElseIf oInventoryRecord.GetDetail() Then
-                            oInventoryRecord.Quantity -= oDetailRecord.QtyOrdered
-                            oInventoryRecord.TotalQty -= oDetailRecord.QtyOrdered
+                        If oInventoryRecord.GetDetail() Then
+                            ' A consumption's counts come back, its lifetime total stays; a storing takes both back.
+                            If m_RefSalesOrderHeaderRecord.StoredOrderType = lbeSalesOrderType.计次消费单 Then
+                                oInventoryRecord.Quantity += fQty
+                            Else
+                                oInventoryRecord.Quantity -= oDetailRecord.QtyOrdered
+                                oInventoryRecord.TotalQty -= oDetailRecord.QtyOrdered
+                            End If
                             oInventoryRecord.SetModified()
                             oInventoryRecord.SubmitExtend(False)
                         End If
