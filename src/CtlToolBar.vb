@@ -493,8 +493,8 @@ Public Class CtlToolBar
                     If InStr(oDDL.KeyValue, sFuncKey, CompareMethod.Text) > 0 Then
                         ' AttachUserRecord must have run first, because m_UserRecord is read
                         ' without a Nothing check. A missing right disables the item whatever
-                        ' bEnabled says.
-                        If Me.m_UserRecord.CheckRight(oDDL.FuncID) Then
+                        ' bEnabled says; a public function needs none.
+                        If oDDL.IsPublic OrElse Me.m_UserRecord.CheckRight(oDDL.FuncID) Then
                             oToolStripItem.Enabled = bEnabled
                         Else
                             oToolStripItem.Enabled = False

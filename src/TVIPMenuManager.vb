@@ -105,7 +105,7 @@ Public Class TVIPMenuManager
                     Dim oFunc As CFunc = oMenuItem.Tag
                     If Not oFunc Is Nothing Then
                         If InStr(oFunc.KeyValue, sFuncKey, CompareMethod.Text) > 0 Then
-                            If m_App.CurrentUser.CheckRight(oFunc.FuncID) Then '有权的情况下才可以开启按钮
+                            If oFunc.IsPublic OrElse m_App.CurrentUser.CheckRight(oFunc.FuncID) Then '有权的情况下才可以开启按钮
                                 oToolStripMenuItem.Enabled = bEnabled
                             Else
                                 oToolStripMenuItem.Enabled = False

@@ -170,10 +170,10 @@ Module mdlFuncs
 
     Public Function SafePath(ByVal sPath As String) As String
         If Len(sPath) > 0 Then
-            If Right(sPath, 1) = "\" Then
+            If Right(sPath, 1) = IO.Path.DirectorySeparatorChar Then
                 Return sPath
             Else
-                Return sPath & "\"
+                Return sPath & IO.Path.DirectorySeparatorChar
             End If
         Else
             Return ""

@@ -68,7 +68,7 @@ Public Class CTableCacheMustGroup
 		Me.Add(New CTableCache(Me, "Sys_OwnerConfig", True, True)) '企业信息维护表
 		Me.Add(New CTableCache(Me, "Sys_PrinterSetup", True, True)) '打印设定表
 		Me.Add(New CTableCache(Me, "VIP_CoreParameter", True, True)) 'VIP核心参数设定表
-		Me.Add(New CTableCache(Me, "VIP_UserShops", True, True)) '用户对应可操作的店铺
+		Me.Add(New CTableCache(Me, "VIP_UsersData", True, True)) '用户对应可操作的店铺
 		Me.Add(New CTableCache(Me, "VIP_Grid_Control", True, True))
 	End Sub
 
@@ -79,7 +79,7 @@ Public Class CTableCacheMustGroup
 	''' </summary>
 	Public Overrides Function CreateTableByName(ByVal oDestApp As lbDataAccessHelper.TApplicationBase, ByVal sTableName As String) As TTableBase
 		Select Case sTableName
-			' This name and VIP_UsersData have a Case below but no CTableCache entry in New.
+			' This name has a Case below but no CTableCache entry in New.
 			Case "Human_EmployeeCntCsmMention" : Return New HumanResources.CEmployeeCountConsumeMentionTbl(oDestApp)
 			Case "Human_EmployeeConsumeMention" : Return New HumanResources.CEmployeeConsumeMentionTbl(oDestApp)  '员工消费提成比例设定表
 			Case "Human_EmployeeSaleCardMention" : Return New HumanResources.CEmployeeSaleCardMentionTbl(oDestApp)  '员工售卡提成比例设定表

@@ -131,7 +131,7 @@ Public Class CTableCacheVIPGroup
         Add(New CTableCache(Me, "VIP_Users", True, False))    '注意⊙是否允许并发
         ' Keep new VIP tables above the category call below, which is passed the whole group to
         ' tag its tables.
-        Add(New CTableCache(Me, "VIP_UserShops", True, False))    '注意⊙是否允许并发
+        Add(New CTableCache(Me, "VIP_UsersData", True, False))    '注意⊙是否允许并发
 
 
         '设置所有表类型

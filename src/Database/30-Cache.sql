@@ -539,6 +539,20 @@ create trigger VIP_CoreParameter_Deleted after delete on VIP_CoreParameter begin
     insert into VIP_CoreParameter_Tombstone (RegisterID, DeletionDate) values (old.RegisterID, getdate()); end
 GO
 
+-- VIP_UsersData
+alter table VIP_UsersData add LastEditDate datetime;
+create table VIP_UsersData_Tombstone (RegisterID int, UserID int, DeletionDate datetime);
+GO
+create trigger VIP_UsersData_Added after insert on VIP_UsersData when new.LastEditDate is null begin
+    update VIP_UsersData set LastEditDate = getdate() where rowid = new.rowid; end
+GO
+create trigger VIP_UsersData_Edited after update on VIP_UsersData when new.LastEditDate is old.LastEditDate begin
+    update VIP_UsersData set LastEditDate = getdate() where rowid = new.rowid; end
+GO
+create trigger VIP_UsersData_Deleted after delete on VIP_UsersData begin
+    insert into VIP_UsersData_Tombstone (RegisterID, UserID, DeletionDate) values (old.RegisterID, old.UserID, getdate()); end
+GO
+
 -- VIP_Grid_Control
 alter table VIP_Grid_Control add LastEditDate datetime;
 create table VIP_Grid_Control_Tombstone (RegisterID int, UserState smallint, GridID nvarchar(50), FieldName nvarchar(50), DeletionDate datetime);

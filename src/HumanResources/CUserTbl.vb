@@ -442,7 +442,7 @@ Namespace HumanResources
                 For j As Integer = 0 To oDbTbl.Rows.Count - 1
                     With oDbTbl.Rows(j)
                         oCreateSql = New Sys.CCreateTableSql(Me.App, .Item("TableType"), .Item("TableID"))
-                        Me.DB.ExecSql(sSql)
+                        Me.DB.ExecSql("drop table " & oCreateSql.TableName)
                         Me.DB.DisplayErrorMsgIfExist()
                     End With
                 Next

@@ -135,6 +135,8 @@ Namespace Products
         ''' </summary>
         Public Sub EmptyCurrentQty()
             Dim sSql As String
+            ' The update names the table without the listing's alias "a".
+            TableAlias = ""
             Dim Where As String = GetWhereSegment_SelectAll()
             sSql = DB.UpdateHead & " " & TableName & " set CurrentQty=0 " & lbDataAccessHelper.lbnDataAccess.TTableBase.ValidatedWhere(Where)
             DB.NonQuery(sSql, CommandType.Text, Nothing)

@@ -187,7 +187,7 @@ Public Class CGiftTbl
             ' A cut-off at or before the zero date means no cut-off, so the gift never expires.
             If Me.CutOffDate <= CFormat.ZeroDate() Then Return True
             ' The cut-off day itself still counts as valid.
-            Return CFormat.CurrentDate() <= Me.CutOffDate
+            Return CFormat.CurrentDate().Date <= Me.CutOffDate.Date
         End Function
         Protected Overrides Function OnBeforeDelete() As Boolean
             Return MyBase.OnBeforeDelete()

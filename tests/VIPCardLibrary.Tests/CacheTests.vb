@@ -40,7 +40,7 @@ Public Class CacheTests
             oTbl.LoadSynchronizeRecords(oApp, Now.AddDays(-1), Now)
             Assert.False(oApp.DB.HasError(), oMust(i).TableName)
         Next
-        Assert.Equal("VIP_UserShops", String.Join(",", oUnbuilt))
+        Assert.Equal("", String.Join(",", oUnbuilt))
         Assert.IsType(Of VIPServer.Registry.CRegistryCacheTbl)(oMgr.CreateTableByName(oApp, "VIP_Registry"))
         Assert.Null(oMgr.CreateTableByName(oApp, "Purch_OrderHeader"))
         Dim oCaches = oMgr.Groups.SelectMany(Function(g) Enumerable.Range(0, g.Count).Select(Function(i) CType(g(i), CTableCache))).ToList()
@@ -68,11 +68,15 @@ Public Class CacheTests
 
         Dim oBox = CacheUnit(oServer, "kg") : oBox = CacheUnit(oServer, "box") : CacheUnit(oServer, "pcs")
         oServer.DB.ExecSql("update Prod_Unit set LastEditDate='2000-01-01 00:00:00' where UnitName='pcs'")
+        Dim oShops As CUsersDataTbl.CUsersDataRecord = New CUsersDataTbl(oServer, 1, False).NewRecord(lbeRecordState.NewAdd)
+        oShops.SetShopIDDict(New Dictionary(Of Integer, Integer) From {{3, 3}, {5, 5}})
+        Assert.True(oShops.SubmitExtend(False))
         Dim dStart As Date = Now.AddMinutes(-1)
         Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
         Assert.Equal("11 1 kg,11 2 box", CacheRows(oCache, "select RegisterID, UnitID, UnitName from Prod_Unit order by UnitID"))
         Assert.Equal("2/0", oResults("Prod_Unit"))
         Assert.Equal("1/0", oResults("VIP_Registry"))
+        Assert.Equal("1/0", oResults("VIP_UsersData"))
 
         ' box renamed, kg deleted long ago (outside the window): only the rename moves
         oBox.UnitName = "carton"

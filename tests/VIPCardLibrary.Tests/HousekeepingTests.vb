@@ -193,8 +193,9 @@ Public Class HousekeepingTests
                     For Each sDir In {"Icons", "MyDocuments", "Bak", "FileLog"}
                         Assert.True(IO.Directory.Exists(IO.Path.Combine(sPath, sDir)), sDir)
                     Next
-                    Assert.Equal(sPath & "\DB", oFM.DBPath)
-                    Assert.Equal(sPath & "\Menus\FuncList.mnu", oFM.GetMenuFile())
+                    ' Folders end with the platform's separator: inside sPath under Mono too.
+                    Assert.Equal(IO.Path.Combine(sPath, "DB"), oFM.DBPath)
+                    Assert.Equal(IO.Path.Combine(sPath, "Menus\FuncList.mnu"), oFM.GetMenuFile())
                     oFM.SetDBPath("/data/db")
                     Assert.Equal("/data/db", oFM.DBPath)
 
@@ -389,6 +390,10 @@ Public Class HousekeepingTests
         Dim oSearch As New Panel With {.Size = New Drawing.Size(600, 400)}
         oBack.CreateEditorControls(oSearch, True)
         Assert.Equal("Field1", oSearch.Controls.Cast(Of Control)().Single().Name)
+
+        ' The shop owner's user tables go with its user.
+        oApp.CurrentUser.DropUserTables()
+        Assert.Equal(0L, CLng(oApp.DB.GetDataTable("select count(*) from sqlite_master where name='zzz_MemberTbl_11_1'").Rows(0)(0)))
     End Sub
 
 End Class

@@ -318,6 +318,10 @@ Public Class ProductsTests
         Dim oCup = AddGift("水杯", 1, Today.AddDays(1)), oPen = AddGift("钢笔", 2, Today.AddDays(-1))
         Assert.True(oCup.TodayIsValid())
         Assert.False(oPen.TodayIsValid())
+        ' A cut-off today, as a date picker gives it, still counts.
+        Dim oLastDay As CGiftTbl.CGiftRecord = oGiftTbl.NewRecord(lbeRecordState.NewAdd)
+        oLastDay.CutOffDate = Today
+        Assert.True(oLastDay.TodayIsValid())
         Dim oItems = oGiftTbl.GiftIDComboBoxFillItems()
         Assert.Equal({"水杯", "钢笔"}, {oItems.GetValue(oCup.GiftID), oItems.GetValue(oPen.GiftID)})
 
@@ -331,6 +335,14 @@ Public Class ProductsTests
         ' Three exchanged (the sign does not matter): 7 left, 3 out.
         oCup.UpdateCoreData(-3)
         Assert.Equal({7.0, 3.0}, oApp.DB.GetDataTable("select Quantity, SalesQty from Prod_Gift where GiftID=" & oCup.GiftID).Rows(0).ItemArray.Select(Function(v) CDbl(v)).ToArray())
+
+        ' A member's product counts, listed, then emptied: the total stays.
+        Dim oProduct = AddProduct(New CProductTbl(oApp), "A", 0)
+        Dim oQtyTbl As New CMemberProductQtyTbl(oApp, False)
+        Assert.True(CType(oQtyTbl.NewRecord(lbeRecordState.NewAdd), CMemberProductQtyTbl.CMemberProductQtyRecord).AddConsumedQty(1, oProduct.ProductID, 5))
+        Assert.Equal(1, oQtyTbl.LoadFromTable())
+        oQtyTbl.EmptyCurrentQty()
+        Assert.Equal({5.0, 0.0}, oApp.DB.GetDataTable("select TotalQty, CurrentQty from Prod_MemberProductQty").Rows(0).ItemArray.Select(Function(v) CDbl(v)).ToArray())
     End Sub
 
     <Fact>

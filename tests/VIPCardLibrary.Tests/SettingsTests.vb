@@ -122,7 +122,7 @@ Public Class SettingsTests
         Assert.True(IO.File.Exists(sZip))
         Dim oHis As DataTable = oApp.DB.GetDataTable("select IsOK, DestFileName from Sys_BackupHistory where RegisterID=11")
         Assert.Equal(1, oHis.Rows.Count)
-        Assert.Equal(sBak & "\" & SettingsDay(0, ".zip"), oHis.Rows(0)("DestFileName"))
+        Assert.Equal(sZip, oHis.Rows(0)("DestFileName"))
         Assert.Equal(255L, CLng(oHis.Rows(0)("IsOK")))
         Assert.True(oTask.DoRestoreZipBackup(sZip, IO.Path.Combine(sDir, "Restored")))
         Dim oRestored As New TExampleApplication(IO.Path.Combine(sDir, "Restored", TVersionInfo.C_FirebirdClientDB))

@@ -81,8 +81,10 @@ Public Class UITests
             Assert.False(oBar.FindToolStripItem("sysCoreParameter").Enabled)
             oBar.UpdateButtonState("sysCore", True)
             Assert.True(oBar.FindToolStripItem("sysCoreParameter").Enabled)
-            oBar.UpdateButtonState("SaveAll", True)         ' public, but not a right the registrant's trade gives
+            oBar.UpdateButtonState("SaveAll", False)        ' public: no right asked, turned off and on again
             Assert.False(oBar.FindToolStripItem("SaveAll").Enabled)
+            oBar.UpdateButtonState("SaveAll", True)
+            Assert.True(oBar.FindToolStripItem("SaveAll").Enabled)
 
             For Each t In {New With {.e = Enums.lbeButtonImageSizeType.MiddleIcon, .n = 32, .h = 54}, New With {.e = Enums.lbeButtonImageSizeType.BigIcon, .n = 48, .h = 70}}
                 oBar.ButtonImageSizeType = t.e
@@ -126,17 +128,22 @@ Public Class UITests
             Assert.Equal({300, 301}, oCreator.GetHelpTreeFuncs().ToSortedArray().Select(Function(f) f.FuncID).ToArray())
 
             ' the menu manager keeps refused items, disabled (its check reads the group only)
+            oApp.UR.AddFunc(500, 0, CFuncTypeList.Normal, "sysSaveAll", "全部保存").IsPublic = True
             Dim oMgr As New TVIPMenuManager(oApp)
             Dim oBar As New MenuStrip
             oMgr.ToolStrip = oBar
             oMgr.AddFromFuncs(oApp.UR.Funcs.GetSubFuncs(True))
-            Assert.Equal("核心参数(x),会员管理,报表", UINames(oBar.Items))
+            Assert.Equal("核心参数(x),会员管理,报表,全部保存(x)", UINames(oBar.Items))
+            oMgr.UpdateMenuItemState("SaveAll", True)       ' public: no right asked, turned on and off again
+            Assert.True(oBar.Items(3).Enabled)
+            oMgr.UpdateMenuItemState("SaveAll", False)
+            Assert.False(oBar.Items(3).Enabled)
             Assert.Equal("会员登记,,会员删除(x)", UINames(CType(oBar.Items(1), ToolStripMenuItem).DropDownItems))
             oMgr.UpdateMenuItemState("mnuMember", False)
             Assert.False(oBar.Items(1).Enabled)
             oMgr.UpdateMenuItemState("mnuReport", True)     ' the group has it, the trade not: turned off
             oMgr.UpdateMenuItemState("sysCore", True)
-            Assert.Equal("核心参数(x),会员管理(x),报表(x)", UINames(oBar.Items))
+            Assert.Equal("核心参数(x),会员管理(x),报表(x),全部保存(x)", UINames(oBar.Items))
         End Using
 
         Dim oNav As New Sys.CFuncNavigate
