@@ -7,10 +7,9 @@ Namespace AutoTasks
 Public Class CAutoTaskManager
     Private m_App As TCommonApplicationLib
     ''' <summary>
-    ''' Starts at construction time, so LoadAutoTasks on the same calendar day finds no change of
-    ''' date.
+    ''' Starts at the zero date, so the first LoadAutoTasks of a new manager loads the items.
     ''' </summary>
-    Private m_TaskTime As Date = Now()
+    Private m_TaskTime As Date = CFormat.ZeroDate()
     Public Sub New(ByVal oApp As TCommonApplicationLib)
         m_App = oApp
     End Sub

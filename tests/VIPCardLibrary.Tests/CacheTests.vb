@@ -114,17 +114,6 @@ Public Class CacheTests
         Assert.Equal("1", CacheRows(oCache, "select DeleteFlag from Human_WKType"))
     End Sub
 
-    ''' <summary>A host's task manager that loads its tasks at once (LoadAutoTasks waits for a new day).</summary>
-    Private Class CTodayAutoTaskManager
-        Inherits AutoTasks.CAutoTaskManager
-        Public Sub New(ByVal oApp As TCommonApplicationLib)
-            MyBase.New(oApp)
-        End Sub
-        Public Sub LoadNow()
-            OnLoadRuleStoredValHistory()
-        End Sub
-    End Class
-
     ''' <summary>A host's backup task: no zip packer.</summary>
     Private Class CHostAutoTask
         Inherits TAutoTaskBase
@@ -139,30 +128,44 @@ Public Class CacheTests
         End Function
     End Class
 
+    ''' <summary>Rule top-ups of 1000 (first 200, then 50 every 30 days, 3 times) stored 40 and 5 days back.</summary>
     <Fact>
-    Public Sub J31_AutoTasksAreOneItemPerRuleTopUpAndLeaveTheRowsAsTheyAre()
+    Public Sub J31_AutoTasksGiveTheRuleTopUpsLaterGifts()
         Dim oApp = NewLoggedOnApp()
-        Dim oTbl As New VIPCardLibrary.Sales.Order.CRuleStoredValHistoryTbl(oApp)
-        For n As Integer = 1 To 2
-            Dim oRule As VIPCardLibrary.Sales.Order.CRuleStoredValHistoryTbl.CRuleStoredValHistoryRecord = oTbl.NewRecord(lbeRecordState.NewAdd)
-            oRule.SeperateDays = 30 : oRule.GiveAmountEveryTime = 10 : oRule.GiveTotalCount = 3 : oRule.GaveCount = n
-            Assert.True(oRule.SubmitExtend(False))
+        Dim oGrade As Sales.CMemberGradeTbl.CMemberGradeRecord = New Sales.CMemberGradeTbl(oApp).NewRecord(lbeRecordState.NewAdd)
+        oGrade.GradeName = "金卡"
+        Assert.True(oGrade.SubmitExtend(False))
+        Dim oRule As Sales.CMemberGradeStoreValueRuleTbl.CMemberGradeStoreValueRuleRecord = New Sales.CMemberGradeStoreValueRuleTbl(oApp, oGrade).NewRecord(lbeRecordState.NewAdd)
+        oRule.StoredValueAmount = 1000 : oRule.FirstGiveAmount = 200 : oRule.SeperateDays = 30 : oRule.GiveAmountEveryTime = 50 : oRule.GiveTotalCount = 3
+        Assert.True(oRule.SubmitExtend(False))
+        For Each nDaysBack As Integer In {40, 5}
+            Dim oMember As Sales.CMemberTbl.CMemberRecord = New Sales.CMemberTbl(oApp, False, False).NewRecord(lbeRecordState.NewAdd)
+            oMember.CardNo = "R" & nDaysBack : oMember.MemberGradeID = oGrade.MemberGradeID
+            Assert.True(oMember.SubmitExtend(False))
+            Dim oFormula As New Formulas.CRuleStoreHeaderFormula(oApp, oMember, New Sales.Order.CSalesOrderHeaderTbl(oApp, False, Enums.lbeSalesOrderType.规则储值单).NewRecord(lbeRecordState.NewAdd))
+            oFormula.SetStoredRule(oRule)
+            oFormula.CalculateFts() : oFormula.AddRecordsToBatchSubmit() : oFormula.CheckOutOrder(0)
+            oApp.DB.ExecSql("update Sales_RuleStoredValHistory set StoreTime=" & oApp.DB.AddC(Now.AddDays(-nDaysBack)) & " where MemberID=" & oMember.MemberID)
         Next
-        Dim oSameDay As New AutoTasks.CAutoTaskManager(oApp)
-        oSameDay.LoadAutoTasks()
-        Assert.Equal(0, oSameDay.AutoTaskItems.Count)
+        Dim sState As String = "select m.CardNo, d.StoredValueAmount, r.GaveCount, r.Completed from Sales_RuleStoredValHistory r join Sales_Member m on m.MemberID=r.MemberID join Sales_MemberData d on d.MemberID=r.MemberID order by m.CardNo"
 
-        Dim oMgr As New CTodayAutoTaskManager(oApp)
-        oMgr.LoadNow()
-        Assert.Equal(2, oMgr.AutoTaskItems.Count)
-        Dim oItem As AutoTasks.CAutoTaskItemRuleStoreVal = oMgr.AutoTaskItems(0)
-        Assert.Equal(VIPCardLibrary.Enums.lbeAutoTaskType.按规则定时充值, oItem.AutoTaskType)
-        Assert.False(oItem.Completed)
-        Assert.False(oItem.ShouldToExec(Now))
-        Assert.False(oItem.ExecTask())
-        oItem.SetCompleted()
-        Assert.True(oItem.Completed)
-        Assert.Equal("1 0,2 0", CacheRows(oApp, "select GaveCount, Completed from Sales_RuleStoredValHistory order by RuleStoreID"))
+        ' A new manager loads both rows at once; only the gift due after 30 days is given, once.
+        Dim oMgr As New AutoTasks.CAutoTaskManager(oApp)
+        oMgr.LoadAutoTasks()
+        Dim oItems = Enumerable.Range(0, oMgr.AutoTaskItems.Count).Select(Function(i) CType(oMgr.AutoTaskItems(i), AutoTasks.CAutoTaskItemRuleStoreVal)).ToList()
+        Assert.Equal(2, oItems.Count)
+        Assert.True(oItems.All(Function(o) o.ShouldToExec(Now)))
+        Dim oDue = oItems.Single(Function(o) o.ExecTask())
+        Assert.False(oItems.Any(Function(o) o.ExecTask()))
+        Assert.Equal("R40 250 1 0,R5 200 0 0", CacheRows(oApp, sState))
+        Assert.Equal("50", CacheRows(oApp, "select h.StoredValueAmount from Sales_MemberStoredValHistory h join Sales_RuleStoredValHistory r on r.OrderID=h.OrderID and r.MemberID=h.MemberID where h.ReasonID=" & CInt(Enums.lbeStoredValReasonID.赠送储值)))
+
+        ' 100 days on, the two gifts left are due: then the row is completed.
+        oApp.DB.ExecSql("update Sales_RuleStoredValHistory set StoreTime=" & oApp.DB.AddC(Now.AddDays(-100)) & " where GaveCount=1")
+        Assert.True(oDue.ExecTask() AndAlso oDue.ExecTask())
+        Assert.False(oDue.ExecTask() OrElse oDue.ShouldToExec(Now))
+        oItems.Single(Function(o) o IsNot oDue).SetCompleted()
+        Assert.Equal("R40 350 3 1,R5 200 0 1", CacheRows(oApp, sState))
 
         Dim oTime = New CHostAutoTask(oApp).AutoTasksTimeRecord
         oTime.AutoStoreVal = 1 : oTime.RuleStoreValTime = Today.AddHours(2.5)
