@@ -152,7 +152,7 @@ Namespace lbDataAccessHelper.lbnDB
             Return "'" & (s & "").Replace("'", "''") & "'"
         End Function
         ''' <summary>
-        ''' A value as stored: dates as text, booleans as 1/0, enums as numbers, Single and Decimal
+        ''' A value as stored: dates as text, booleans as 1/0, enums and whole Decimals as Long, Single and Decimal
         ''' as Double (Single rounded to its 7 digits), texts cut to nSize when given.
         ''' </summary>
         Private Shared Function DbValue(ByVal v As Object, Optional ByVal nSize As Integer = 0) As Object
