@@ -81,7 +81,7 @@ Public Class CFileManager
     End Property
 
     Public Function GetMenuFile() As String
-        Return mdlFuncs.SafePath(AppPath) & "Menus\FuncList.mnu"
+        Return mdlFuncs.SafePath(MenuPath) & "FuncList.mnu"
     End Function
 
     Public ReadOnly Property IconsPath() As String

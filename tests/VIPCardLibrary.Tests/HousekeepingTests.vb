@@ -195,7 +195,7 @@ Public Class HousekeepingTests
                     Next
                     ' Folders end with the platform's separator: inside sPath under Mono too.
                     Assert.Equal(IO.Path.Combine(sPath, "DB"), oFM.DBPath)
-                    Assert.Equal(IO.Path.Combine(sPath, "Menus\FuncList.mnu"), oFM.GetMenuFile())
+                    Assert.Equal(IO.Path.Combine(sPath, "Menus", "FuncList.mnu"), oFM.GetMenuFile())
                     oFM.SetDBPath("/data/db")
                     Assert.Equal("/data/db", oFM.DBPath)
 
