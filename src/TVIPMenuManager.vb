@@ -69,10 +69,10 @@ Public Class TVIPMenuManager
         End If
     End Sub
     ''' <summary>
-    ''' Overload taking the function object; it checks by FuncID.
+    ''' Overload taking the function object; a public function passes, others are checked by FuncID.
     ''' </summary>
     Public Function CheckRight(ByVal oUserRecord As HumanResources.CUserTbl.CUserRecord, ByVal oFunc As CFunc, ByVal oFuncDict As Dictionary(Of Integer, Integer))
-        Return CheckRight(oUserRecord, oFunc.FuncID, oFuncDict)
+        Return oFunc.IsPublic OrElse CheckRight(oUserRecord, oFunc.FuncID, oFuncDict)
     End Function
     ''' <summary>
     ''' No user means no right. Registry users and shop owners have every function; others have only

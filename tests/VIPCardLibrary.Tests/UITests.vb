@@ -127,13 +127,13 @@ Public Class UITests
             Assert.Equal({301}, oRaised.ToArray())
             Assert.Equal({300, 301}, oCreator.GetHelpTreeFuncs().ToSortedArray().Select(Function(f) f.FuncID).ToArray())
 
-            ' the menu manager keeps refused items, disabled (its check reads the group only)
+            ' the menu manager keeps refused items, disabled; a public item is enabled
             oApp.UR.AddFunc(500, 0, CFuncTypeList.Normal, "sysSaveAll", "全部保存").IsPublic = True
             Dim oMgr As New TVIPMenuManager(oApp)
             Dim oBar As New MenuStrip
             oMgr.ToolStrip = oBar
             oMgr.AddFromFuncs(oApp.UR.Funcs.GetSubFuncs(True))
-            Assert.Equal("核心参数(x),会员管理,报表,全部保存(x)", UINames(oBar.Items))
+            Assert.Equal("核心参数(x),会员管理,报表,全部保存", UINames(oBar.Items))
             oMgr.UpdateMenuItemState("SaveAll", True)       ' public: no right asked, turned on and off again
             Assert.True(oBar.Items(3).Enabled)
             oMgr.UpdateMenuItemState("SaveAll", False)
