@@ -65,7 +65,8 @@ Public Class CTableCacheManager
             RaiseEvent SyncProgress(Me, New CSyncProgressArgs(oTable.TableName, i + 1, nMaximum))
         Next
         For i As Integer = 0 To oTable.Rows.UBound
-            oTable.Rows(i).SetValuesToFields()
+            ' The row goes as loaded from the server, keys included, not as its record would save it.
+            oTable.Fields.GetValuesFromDataRow(oTable.Rows(i).LoadedDataRow)
             oDB.NonQuery(oDB.DeleteHead & oTable.TableName & TTableBase.ValidatedWhere(oTable.GetWhereSegment()))
             Dim oParams As New lbnDB.CProcParamList()
             Dim oCols As New List(Of String)

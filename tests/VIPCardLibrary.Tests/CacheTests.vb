@@ -71,12 +71,16 @@ Public Class CacheTests
         Dim oShops As CUsersDataTbl.CUsersDataRecord = New CUsersDataTbl(oServer, 1, False).NewRecord(lbeRecordState.NewAdd)
         oShops.SetShopIDDict(New Dictionary(Of Integer, Integer) From {{3, 3}, {5, 5}})
         Assert.True(oShops.SubmitExtend(False))
+        oShops = New CUsersDataTbl(oServer, 3, False).NewRecord(lbeRecordState.NewAdd)
+        oShops.SetShopIDDict(New Dictionary(Of Integer, Integer) From {{7, 7}})
+        Assert.True(oShops.SubmitExtend(False))
         Dim dStart As Date = Now.AddMinutes(-1)
         Assert.True(oMgr.Synchronize(oServer, oCache, dStart, Now))
         Assert.Equal("11 1 kg,11 2 box", CacheRows(oCache, "select RegisterID, UnitID, UnitName from Prod_Unit order by UnitID"))
         Assert.Equal("2/0", oResults("Prod_Unit"))
         Assert.Equal("1/0", oResults("VIP_Registry"))
-        Assert.Equal("1/0", oResults("VIP_UsersData"))
+        Assert.Equal("2/0", oResults("VIP_UsersData"))
+        Assert.Equal("1:3,5;3:7", String.Join(";", oCache.DB.GetDataTable("select UserID, ShopIDList from VIP_UsersData order by UserID").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1))))
 
         ' box renamed, kg deleted long ago (outside the window): only the rename moves
         oBox.UnitName = "carton"

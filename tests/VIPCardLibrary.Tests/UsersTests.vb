@@ -220,6 +220,13 @@ Public Class UsersTests
         Next
         Assert.Equal("7:1:1,7:2:2,8:1:1,8:2:2", String.Join(",", oApp.DB.GetDataTable("select OrderID, StoredID, WorkerID from Human_EmployeeStoredValHistory where ShopID=1 and YearID=2024 and MonthID=3 order by OrderID, StoredID").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1) & ":" & r(2))))
 
+        ' A line without a worker is below WorkerID's lower limit: refused, nothing stored.
+        Dim oNoWorker As CWorkerStoredValHistoryTbl.CWorkerStoredValHistoryRecord = oFirstLine.Table.NewRecord(lbeRecordState.Added)
+        oNoWorker.StoredID = 3 : oNoWorker.LineAmountDiscount = 50 : oNoWorker.MentionMoney = 5
+        Assert.False(oNoWorker.SubmitExtend(False))
+        Assert.Equal("WorkerID 不能小于 1!", oApp.DB.Errors.LastError.Message)
+        Assert.Equal(4, oApp.DB.GetDataTable("select * from Human_EmployeeStoredValHistory").Rows.Count)
+
         Dim oEx As New CWorkerStoredValHistoryTblEx(oApp)
         oEx.LoadByOrderID(8)
         Assert.Equal(2, oEx.Rows.Count)

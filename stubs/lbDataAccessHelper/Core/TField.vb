@@ -32,7 +32,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         Protected MustOverride Function NormalizeValue(ByVal v As Object) As Object
     End Class
 
-    ''' <summary>Lower limit of a value, for editors.</summary>
+    ''' <summary>Lower limit of a value: a record holding a table field below it is not saved.</summary>
     Public Class TFieldLimit
         Public Value As Object = Nothing
     End Class

@@ -8,6 +8,8 @@ Namespace lbDataAccessHelper.lbnDataAccess
         Friend m_State As lbeRecordState = lbeRecordState.Added
         Public Insert_Date As Date = TField.ZeroDate
         Public Modify_Date As Date = TField.ZeroDate
+        ''' <summary>The row the record was last loaded from (GetValuesFromDataRow), as it came; Nothing before.</summary>
+        Public LoadedDataRow As DataRow = Nothing
 
         Public Sub New(ByVal oTable As TTableBase)
             m_Table = oTable
@@ -72,6 +74,7 @@ Namespace lbDataAccessHelper.lbnDataAccess
         End Sub
         ''' <summary>Takes the row's values; fields without a column become empty.</summary>
         Public Sub GetValuesFromDataRow(ByVal dr As DataRow)
+            LoadedDataRow = dr
             m_Table.Fields.EmptyValues()
             m_Table.Fields.GetValuesFromDataRow(dr)
             GetValuesFromFields()
@@ -233,13 +236,21 @@ Namespace lbDataAccessHelper.lbnDataAccess
             If bPopupErrMsg Then DB.DisplayErrorMsgIfExist()
             Return bOK
         End Function
-        ''' <summary>OnValidated, then the unique constraints: no other row may hold the same values.</summary>
+        ''' <summary>OnValidated, then the lower limits (MinLtd) of the table fields, then the unique constraints: no other row may hold the same values.</summary>
         Private Function pValidate() As Boolean
             Dim oErr As CError = OnValidated()
             If oErr IsNot Nothing Then
                 DB.Errors.Add(oErr)
                 Return False
             End If
+            For i As Integer = 0 To m_Table.Fields.UBound
+                With m_Table.Fields(i)
+                    If .IsTableField() AndAlso .MinLtd.Value IsNot Nothing AndAlso .Value < .MinLtd.Value Then
+                        DB.Errors.Add(3, .Name, .Text & " 不能小于 " & CStr(.MinLtd.Value) & "!")
+                        Return False
+                    End If
+                End With
+            Next
             Dim sKey As String = m_Table.GetWhereSegment("")
             For Each oUC As CUniqueConstraint In m_Table.UniqueConstraints
                 Dim sWhere As String = oUC.GetValueCondition()
