@@ -43,9 +43,9 @@ Public Class CFormat
         Dim nMonth As Integer
         Dim nYear As Integer = dDate.Year
         nMonth = dDate.Month
-        ' Builds a month/day/year string that is parsed with the current culture, so the result
-        ' depends on how that culture orders the parts.
-        Return CDate(CStr(nMonth) & "/01/" & CStr(nYear))
+        ' Builds the date from its year, month and day parts, so the result does not depend on
+        ' the current culture.
+        Return DateSerial(nYear, nMonth, 1)
     End Function
 
     Public Shared Function GetEnquiryStartDate(ByVal dDate As DateTime) As DateTime
@@ -53,7 +53,7 @@ Public Class CFormat
         Dim nYear As Integer = dDate.Year
         nMonth = dDate.Month
         nDay = dDate.Day
-        Return CDate(CStr(nMonth) & "/" & CStr(nDay) & "/" & CStr(nYear) & " 00:00:00")
+        Return New DateTime(nYear, nMonth, nDay, 0, 0, 0)
     End Function
 
     Public Shared Function GetEnquiryEndDate(ByVal dDate As DateTime) As DateTime
@@ -62,7 +62,7 @@ Public Class CFormat
         nMonth = dDate.Month
         nDay = dDate.Day
         ' The upper bound is 23:59:59 in whole seconds.
-        Return CDate(CStr(nMonth) & "/" & CStr(nDay) & "/" & CStr(nYear) & " 23:59:59")
+        Return New DateTime(nYear, nMonth, nDay, 23, 59, 59)
     End Function
 
     Public Shared Function FormatNumber2(ByVal dNum As Double) As String
