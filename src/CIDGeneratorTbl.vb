@@ -65,11 +65,11 @@ Public Class CIDGeneratorTbl
         MyBase.New(oApp, "Sys_IDGenerator")
         With Me.Fields
             With .AddTextField("TableName", "表名称", 70)
-                ' Only TableName is marked as key; FieldName is stored alongside it but is not
-                ' part of the key.
+                ' TableName and FieldName together form the key.
                 .IsPrimaryKey = True
             End With
             With .AddTextField("FieldName", "字段名称", 70)
+                .IsPrimaryKey = True
                 .ShowInGrid = True
             End With
             .AddNumericField("MaxID", "最大值", MyNumericDataType.mntInteger8)
