@@ -207,7 +207,9 @@ Public Class CUserData
                 oKeyValue.WriteAll(wt)
             Next
             Me.DataChanged = False
+            Return True
         Catch ex As Exception
+            Return False
         End Try
     End Function
 
