@@ -40,17 +40,28 @@ Public Class CtlLtdTitle
     End Sub
 
     ''' <summary>
-    ''' The fonts are created here, so both stay Nothing until Load runs.
+    ''' The fonts not already assigned are created here; the middle title font stays Nothing until Load runs.
     ''' </summary>
     Private Sub CtlLtdTitle_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.DoubleBuffered = True
 
-        m_LtdNameFont = New Font("Arial", 20, FontStyle.Bold)
+        If m_LtdNameFont Is Nothing Then m_LtdNameFont = New Font("Arial", 20, FontStyle.Bold)
         m_MiddleTitleFont = New Font("Arial", 14, FontStyle.Regular)
 
         Me.Cursor = Cursors.Hand
 
+    End Sub
+
+    Private Sub CtlLtdTitle_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If Not m_LtdNameFont Is Nothing Then
+            m_LtdNameFont.Dispose()
+            m_LtdNameFont = Nothing
+        End If
+        If Not m_MiddleTitleFont Is Nothing Then
+            m_MiddleTitleFont.Dispose()
+            m_MiddleTitleFont = Nothing
+        End If
     End Sub
 
     Public Property LtdImg() As Image
@@ -235,6 +246,7 @@ Public Class CtlLtdTitle
             End If
         End Try
 
+        MyBase.OnPaint(e)
     End Sub
 
     Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
