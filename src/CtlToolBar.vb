@@ -226,7 +226,7 @@ Public Class CtlToolBar
                 ' Labels are skipped because no handler is attached to them.
                 If TypeOf oToolStripItem Is ToolStripComboBox Then
                     Dim oToolStripComboBox As ToolStripComboBox = DirectCast(oToolStripItem, ToolStripComboBox)
-                    RemoveHandler oToolStripComboBox.SelectedIndexChanged, AddressOf Me.OnButton_Click
+                    RemoveHandler oToolStripComboBox.SelectedIndexChanged, AddressOf Me.OnSelectedIndexChanged
                 ElseIf TypeOf oToolStripItem Is ToolStripLabel Then
                 Else
                     RemoveHandler oToolStripItem.Click, AddressOf Me.OnButton_Click
