@@ -37,11 +37,11 @@ Public Class CRuleStoreHeaderFormula
 
         m_MemberGradeStoreValueRuleRecord = oMemberGradeStoreValueRuleRecord
 
-        ' The rule's FirstGiveAmount becomes the amount stored on the member. TotalAmount is the
-        ' rule amount plus this, and TotalAmountDiscount is the rule amount alone. For example,
-        ' with 1000 and 200, TotalAmount is 1200, TotalAmountDiscount is 1000 and
-        ' StoredValueAmount is 200.
-        Me.m_StoringValue = Me.MemberGradeStoreValueRuleRecord.FirstGiveAmount
+        ' The rule amount plus the rule's FirstGiveAmount becomes the amount stored on the member.
+        ' TotalAmount is the rule amount plus FirstGiveAmount, and TotalAmountDiscount is the rule
+        ' amount alone. For example, with 1000 and 200, TotalAmount is 1200, TotalAmountDiscount
+        ' is 1000 and StoredValueAmount is 1200.
+        Me.m_StoringValue = Me.MemberGradeStoreValueRuleRecord.StoredValueAmount + Me.MemberGradeStoreValueRuleRecord.FirstGiveAmount
 
         With Me.m_RuleStoreValueRecord
             .CopyRuleFrom(Me.MemberGradeStoreValueRuleRecord)
@@ -49,7 +49,7 @@ Public Class CRuleStoreHeaderFormula
         End With
 
         With Me.SalesOrderHeaderRecord
-            .TotalAmount = Me.m_MemberGradeStoreValueRuleRecord.StoredValueAmount + Me.m_StoringValue
+            .TotalAmount = Me.m_MemberGradeStoreValueRuleRecord.StoredValueAmount + Me.m_MemberGradeStoreValueRuleRecord.FirstGiveAmount
             .TotalAmountDiscount = Me.m_MemberGradeStoreValueRuleRecord.StoredValueAmount
             .StoredValueAmount = Me.m_StoringValue
 

@@ -161,7 +161,7 @@ Public Class CacheTests
         Assert.True(oItems.All(Function(o) o.ShouldToExec(Now)))
         Dim oDue = oItems.Single(Function(o) o.ExecTask())
         Assert.False(oItems.Any(Function(o) o.ExecTask()))
-        Assert.Equal("R40 250 1 0,R5 200 0 0", CacheRows(oApp, sState))
+        Assert.Equal("R40 1250 1 0,R5 1200 0 0", CacheRows(oApp, sState))
         Assert.Equal("50", CacheRows(oApp, "select h.StoredValueAmount from Sales_MemberStoredValHistory h join Sales_RuleStoredValHistory r on r.OrderID=h.OrderID and r.MemberID=h.MemberID where h.ReasonID=" & CInt(Enums.lbeStoredValReasonID.赠送储值)))
 
         ' 100 days on, the two gifts left are due: then the row is completed.
@@ -169,7 +169,7 @@ Public Class CacheTests
         Assert.True(oDue.ExecTask() AndAlso oDue.ExecTask())
         Assert.False(oDue.ExecTask() OrElse oDue.ShouldToExec(Now))
         oItems.Single(Function(o) o IsNot oDue).SetCompleted()
-        Assert.Equal("R40 350 3 1,R5 200 0 1", CacheRows(oApp, sState))
+        Assert.Equal("R40 1350 3 1,R5 1200 0 1", CacheRows(oApp, sState))
 
         Dim oTime = New CHostAutoTask(oApp).AutoTasksTimeRecord
         oTime.AutoStoreVal = 1 : oTime.RuleStoreValTime = Today.AddHours(2.5)

@@ -142,11 +142,11 @@ Public Class StoredValueTests
         oFormula.SetStoredRule(oFormula.MemberGradeTbl.MemberGradeStoreValueRuleTbl.Rows(0))
         SvCheckOut(oFormula)
 
-        ' The order: 1000 received, 1200 in total; the card gets the first gift of 200 and 100 points.
+        ' The order: 1000 received, 1200 in total; the card gets the 1000 and the first gift of 200, and 100 points.
         Assert.Equal(1200.0F, oOrder.TotalAmount)
         Assert.Equal(1000.0F, oOrder.TotalAmountDiscount)
         Dim oData = SvData(oApp, oMember.MemberID)
-        Assert.Equal(200.0F, oData.StoredValueAmount)
+        Assert.Equal(1200.0F, oData.StoredValueAmount)
         Assert.Equal(100.0F, oData.StoredScoreQty)
         ' The rule is copied to the member's rule history, not completed (0 of 3 gifts given).
         Dim dt = oApp.DB.GetDataTable("select OrderID, GiveTotalCount, GiveAmountEveryTime, Completed from Sales_RuleStoredValHistory where MemberID=" & oMember.MemberID)
@@ -312,7 +312,7 @@ Public Class StoredValueTests
         oRuleStore.SetStoredRule(oRule)
         SvCheckOut(oRuleStore)
         Dim oData = SvData(oApp, oMember.MemberID)
-        Assert.Equal({750.0F, 50.0F, 100.0F}, {oData.StoredValueAmount, oData.StoredScoreQty, oData.ConsumedAmount})
+        Assert.Equal({1750.0F, 50.0F, 100.0F}, {oData.StoredValueAmount, oData.StoredScoreQty, oData.ConsumedAmount})
 
         ' Undoing the rule top-up and the top-up leaves the card as sold: 50 and 20 points.
         Dim oUndoRule As New Formulas.Undo.CUndoStoreValueOrder(oApp, oRuleStore.SalesOrderHeaderRecord.OrderID)
