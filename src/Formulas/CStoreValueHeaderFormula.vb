@@ -104,7 +104,8 @@ Namespace Formulas
                 Call pGetSalesWorker()
 
                 ' No commission without a salesperson ID above zero, a found worker record and
-                ' AllowStoreMention above zero; in those cases only the factor is cleared.
+                ' AllowStoreMention above zero; in those cases the factor, the header's commission
+                ' and the worker history are cleared.
                 If SalesWorkerPK > 0 AndAlso Me.m_SalesWorker Is Nothing = False Then
 
                     If Me.SalesWorker.AllowStoreMention > 0 Then
@@ -112,11 +113,15 @@ Namespace Formulas
                     Else
                         '不提成
                         m_EmployeeStoreValMentionFactor = Nothing
+                        Me.SalesOrderHeaderRecord.MentionMoney = 0
+                        Me.WorkerStoredValHistoryTbl.Rows.Clear()
                     End If
 
                 Else
                     '没有设置销售员
                     m_EmployeeStoreValMentionFactor = Nothing
+                    Me.SalesOrderHeaderRecord.MentionMoney = 0
+                    Me.WorkerStoredValHistoryTbl.Rows.Clear()
                 End If
 
             End If
@@ -130,9 +135,14 @@ Namespace Formulas
                 ' The tier is chosen by the order's discounted total, not the list total.
                 Dim MentionFactor As CEmployeeStoreValMentionTbl.CEmployeeStoreValMentionRecord = Me.EmployeeStoreValMentionTbl.Find(LineAmountDiscount)
 
-                ' With no matching tier, the header's MentionMoney and the worker history keep
-                ' whatever they held before.
-                If MentionFactor Is Nothing Then Exit Sub
+                ' With no matching tier, the factor, the header's MentionMoney and the worker
+                ' history are cleared.
+                If MentionFactor Is Nothing Then
+                    m_EmployeeStoreValMentionFactor = Nothing
+                    Me.SalesOrderHeaderRecord.MentionMoney = 0
+                    Me.WorkerStoredValHistoryTbl.Rows.Clear()
+                    Exit Sub
+                End If
 
                 m_EmployeeStoreValMentionFactor = MentionFactor
                 With Me.SalesOrderHeaderRecord
