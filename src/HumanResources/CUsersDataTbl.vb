@@ -108,8 +108,9 @@ Public Class CUsersDataTbl
             Return m_ShopIDDict
         End Function
         Public Sub SetShopIDDict(ByVal oShopIDDict As Dictionary(Of Integer, Integer))
-            ' Only the string changes here. The field gets it on the next SyncWithFields.
+            ' The string changes here and the cached lookup is dropped. The field gets it on the next SyncWithFields.
             ShopIDList = CFuncs.GenFuncIDList(oShopIDDict)
+            m_ShopIDDict = Nothing
         End Sub
         Public Sub Reset()
             If m_ShopIDDict IsNot Nothing Then
