@@ -138,16 +138,16 @@ Namespace HumanResources
         End Function
         ''' <summary>
         ''' New records are not built from this table; NewTable below returns a
-        ''' Sales.Order.CSalesTotalFormatTbl.
+        ''' CWorkerMentionFormatTbl.
         ''' </summary>
         Protected Overloads Overrides Function OnNewRecord() As TRecordBase
-            ' 不要实现这个方法，如果以后需要，使用下面的NewTable重定义新的CSalesTotalFormatTbl
-            Return Nothing  ' 不要实现这个方法，如果以后需要，使用下面的NewTable重定义新的CSalesTotalFormatTbl
+            ' 不要实现这个方法，如果以后需要，使用下面的NewTable重定义新的CWorkerMentionFormatTbl
+            Return Nothing  ' 不要实现这个方法，如果以后需要，使用下面的NewTable重定义新的CWorkerMentionFormatTbl
         End Function
 
 
         Public Overrides Function NewTable() As TTableBase
-            Return New Sales.Order.CSalesTotalFormatTbl(Me.App)
+            Return New CWorkerMentionFormatTbl(Me.App)
         End Function
     End Class
 
