@@ -142,7 +142,11 @@ Public Class CProductTbl
         Dim nUniConst As New TVIPCardUniqueConstraint(Me, "ProductCode")
         UniqueConstraints.AddObject(nUniConst)
 
-        m_CurRecord = New CProductRecord(Me)
+        If eProductType = lbeProductType.ProductSet Then
+            m_CurRecord = New CProductSetRecord(Me)
+        Else
+            m_CurRecord = New CProductRecord(Me)
+        End If
         m_ProductExpandTbl = Nothing
 
         ' The expand table exists only when not enquiry-only and the system table reports an
@@ -821,7 +825,7 @@ Public Class CProductTbl
                         Case lbeTextDisplayMode.ShowPrice
                             sPrice = CFormat.FormatNumber2(PurchasePrice)
                         Case lbeTextDisplayMode.ShowStdCost
-                            sPrice = CFormat.FormatNumber2(SalePrice)
+                            sPrice = CFormat.FormatNumber2(StdCostPrice)
                         Case Else
                             sPrice = CFormat.FormatNumber2(SalePrice)
                     End Select

@@ -102,6 +102,7 @@ Public Class ProductsTests
         Dim oTbl As New CProductTbl(oApp)
         Dim oA = AddProduct(oTbl, "A01", nCateg), oB = AddProduct(oTbl, "B01", nCateg)
         Dim oSetTbl As New CProductTbl(oApp, lbeProductType.ProductSet, False)
+        Assert.Same(oSetTbl.CurRecord, oSetTbl.ProductSetProductTbl.ProductSetRecord)
         Dim oSet As CProductTbl.CProductSetRecord = AddProduct(oSetTbl, "S01", nCateg)
         Dim oItems As New CProductSetProductTbl(oApp, oSet)
         For Each x In {Tuple.Create(oA.ProductID, 2.0F), Tuple.Create(oB.ProductID, 1.0F)}
