@@ -224,9 +224,12 @@ Namespace Products
             Public ReadOnly Property NodeText() As String Implements ITreeViewMgrTreeNode.NodeText
                 Get
                     Dim sTemp As String
-                    ' The owning table must be a CProductTbl or derive from it; otherwise CType
-                    ' throws InvalidCastException when the label is built.
-                    Select Case CType(Table, CProductTbl).TextDisplayMode
+                    ' The owning table's TextDisplayMode is used when it is a CProductTbl or
+                    ' derives from it; any other table, such as this view, uses Normal mode.
+                    Dim oProductTbl As CProductTbl = TryCast(Table, CProductTbl)
+                    Dim eMode As lbeTextDisplayMode = lbeTextDisplayMode.Normal
+                    If oProductTbl IsNot Nothing Then eMode = oProductTbl.TextDisplayMode
+                    Select Case eMode
                         ' Only Normal mode honours the special price. A product with SalePrice
                         ' 12.5, SP_IsSpecialProduct 1 and SP_SpecialPrice 9.9 shows 9.9 in its
                         ' label. The PurchasePrice and ProductSalePrice modes ignore the flag.
