@@ -47,9 +47,9 @@ Public Class CPurchPayTbl
         Public WorkerID As Integer = 0
         Public PayDate As Date = CFormat.CurrentDate
         Public PayType As lbePurchPayType = lbePurchPayType.付款
-        Public PayAmount As Single = 0
+        Public PayAmount As Decimal = 0
         Public PayNote As String = ""
-        Public AdjustAmount As Single = 0
+        Public AdjustAmount As Decimal = 0
         Public AdjustNote As String = ""
 
         Public Sub New(ByVal oTable As TTableBase)
