@@ -24,7 +24,7 @@ Namespace Sales
                 Fd = .AddNumericField("MemberCount", "会员数量")
 
                 Fd = .AddNumericField("GiftCount", "礼品数量")
-                Fd = .AddNumericField("UndoCount", "会员数量")
+                Fd = .AddNumericField("UndoCount", "撤销数量")
 
                 Fd = .AddNumericField("ScoreAddedCount", "积分增加数量")
 
