@@ -158,7 +158,7 @@ Namespace Sales
         End Function
 
         Public Overrides Function NewTable() As lbnDataAccess.TTableBase
-            Return New CShopTotalFormatTbl(Me.App)
+            Return New CMemberDataFormatTbl(Me.App)
         End Function
     End Class
 
