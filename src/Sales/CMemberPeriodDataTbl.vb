@@ -87,7 +87,7 @@ Namespace Sales
             Inherits VIPCardLibrary.TVIPCardRecord
 
             Public MemberID As Integer = 0
-            Public StoredValueAmount As Single = 0
+            Public StoredValueAmount As Decimal = 0
             Public StoredScoreQty As Single = 0
 
             Public Overrides Function UniqueKey() As String
