@@ -209,6 +209,8 @@ Namespace Sales
             ' is invalid SQL.
             If Len(sShopWhere) > 0 Then
               sShopWhere = Me.FdPrefix & "ShopID in (" & sShopWhere & ")"
+            Else
+              sShopWhere = "1=0"
             End If
             sWhere = Me.MergeWhere_And(sWhere, sShopWhere)
           End If
