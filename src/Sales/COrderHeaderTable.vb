@@ -97,16 +97,14 @@ Public Class COrderHeaderTable
 
             With .AddNumericField("FNDeleteFlag", "删除标记", MyNumericDataType.Boolean)
                 .ShowInGrid = False
-            End With
-
-            With .AddTextField("FNReference", "被退货订单号", 10)
-                .ShowInGrid = False
-
-
                 With .ComboBoxFillItems
                     .Add(0, "正常")
                     .Add(1, "删除")
                 End With
+            End With
+
+            With .AddTextField("FNReference", "被退货订单号", 10)
+                .ShowInGrid = False
 
             End With
 
