@@ -197,6 +197,7 @@ Public Class CShopStoredValHistoryTbl
                     .Item("StoredValueReasonID").Value = StoredValueReasonID
                     .Item("StoredScoreReasonID").Value = StoredScoreReasonID
                     .Item("StoredMsgReasonID").Value = StoredMsgReasonID
+                    .Item("StoredType").Value = StoredType
                     .Item("Note").Value = Note
                     .Item("OpShopID").Value = OpShopID
 
@@ -226,6 +227,7 @@ Public Class CShopStoredValHistoryTbl
                     StoredValueReasonID = CType(.Item("StoredValueReasonID").Value, lbeShopStoredValueReason)
                     StoredScoreReasonID = CType(.Item("StoredScoreReasonID").Value, lbeShopStoredScoreReason)
                     StoredMsgReasonID = CType(.Item("StoredMsgReasonID").Value, lbeShopStoredMsgReason)
+                    StoredType = CType(.Item("StoredType").Value, lbeShopStoredType)
                     Note = CType(.Item("Note").Value, String)
                     OpShopID = CType(.Item("OpShopID").Value, Integer)
                     ShopOwnerUserID = CType(.Item("ShopOwnerUserID").Value, Integer)
@@ -370,8 +372,9 @@ Public Class CShopStoredValHistoryTbl
                     .AddParam("CheckStoredMsgCount", oShopRecord.CheckStoredMsgCount, MyDataTEnum.TinyInt, 0)
 
                 End With
+                Dim nErrCountBefore As Integer = DB.Errors.Count
                 DB.ExecProcEx("lbsInsertShopStoredValHistory", oProcParamList)
-                Return True
+                Return DB.Errors.Count <= nErrCountBefore
 
             End If
 
