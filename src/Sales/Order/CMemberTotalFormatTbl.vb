@@ -60,7 +60,7 @@ Namespace Sales.Order
         End Function
 
         Public Overrides Function NewTable() As TTableBase
-            Return New CSalesTotalFormatTbl(Me.App)
+            Return New CMemberTotalFormatTbl(Me.App)
         End Function
     End Class
 
