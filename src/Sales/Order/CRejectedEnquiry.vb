@@ -22,8 +22,8 @@ Namespace Sales.Order
 			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductID", "ProductID", MyDataCategory.Text, lbeFieldCategory.lbeSelectOnlyVirtualField)
 			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "QtyOrdered", "退货数量", MyDataCategory.MoneyData, lbeFieldCategory.lbeSelectOnlyVirtualField)
 			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "LineAmountDiscount", "退货金额", MyDataCategory.MoneyData, lbeFieldCategory.lbeSelectOnlyVirtualField)
-			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductCode", "产品编码", MyDataCategory.MoneyData, lbeFieldCategory.lbeReadOnlyVirtualField)
-			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductName", "产品名称", MyDataCategory.MoneyData, lbeFieldCategory.lbeReadOnlyVirtualField)
+			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductCode", "产品编码", MyDataCategory.Text, lbeFieldCategory.lbeReadOnlyVirtualField)
+			oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductName", "产品名称", MyDataCategory.Text, lbeFieldCategory.lbeReadOnlyVirtualField)
 
 			With oSalesOrderHeaderTbl.Fields
 				' This list alone sets the selected columns and their order.
