@@ -85,7 +85,7 @@ Public Class CRuleStoredValHistoryTbl
     End Function
 
     Public Overrides Function GetRecycleFieldList() As String
-        Return MyBase.GetRecycleFieldList & ",MemberID,StoreID,StoreType,StoreTime,StoredValueAmount,GiveValueAmount"
+        Return MyBase.GetRecycleFieldList & ",MemberID,RuleStoreID,StoreTime,StoredValueAmount,FirstGiveAmount"
     End Function
 
     Public Overrides Function OnGetWhereSegment_SelectAll() As String
