@@ -583,7 +583,11 @@ Namespace Sales.Order
                     oFields.Item("YearID").Value = Me.YearID
                     oFields.Item("MonthID").Value = Me.MonthID
                     oFields.Item("OrderNumber").Value = Me.OrderNumber
-                    oFields.Item("OrderType").Value = Me.OrderType
+                    If Me.StoredOrderType <> lbeSalesOrderType.Unknown Then
+                        oFields.Item("OrderType").Value = Me.StoredOrderType
+                    Else
+                        oFields.Item("OrderType").Value = Me.OrderType
+                    End If
                     oFields.Item("ShopID").Value = Me.ShopID
 
                     oFields.Item("ShopOwnerUserID").Value = Me.ShopOwnerUserID
@@ -856,6 +860,9 @@ Namespace Sales.Order
             End Function
             Public Function GetNote() As String
                 ' The note is the order type's display text, a colon, and the order number.
+                If Me.StoredOrderType <> lbeSalesOrderType.Unknown Then
+                    Return Me.App.ObjectManager.EnumComboItems.OrderTypeItems.GetValue(Me.StoredOrderType) & ":" & Me.OrderNumber
+                End If
                 Return Me.App.ObjectManager.EnumComboItems.OrderTypeItems.GetValue(Me.OrderType) & ":" & Me.OrderNumber
             End Function
 
