@@ -35,8 +35,8 @@ Namespace Sales.Order
             oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "QtyOrdered", "数量", MyDataCategory.DecimalType, lbeFieldCategory.DetailField)
             oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "LineAmountDiscount", "金额", MyDataCategory.DecimalType, lbeFieldCategory.DetailField)
 
-            oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductCode", "产品编码", MyDataCategory.DecimalType, lbeFieldCategory.JoinField)
-            oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductName", "产品名称", MyDataCategory.DecimalType, lbeFieldCategory.JoinField)
+            oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductCode", "产品编码", MyDataCategory.StringType, lbeFieldCategory.JoinField)
+            oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "ProductName", "产品名称", MyDataCategory.StringType, lbeFieldCategory.JoinField)
             oSalesOrderHeaderTbl.Fields.InsertAfter("OrderID", "CategoryID", "产品类别", MyDataCategory.DecimalType, lbeFieldCategory.JoinField)
 
             With oSalesOrderHeaderTbl.Fields
