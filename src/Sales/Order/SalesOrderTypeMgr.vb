@@ -20,7 +20,7 @@ Namespace Sales.Order
         Case Is = 1 : Return sAliasWithComma & "OrderType=" & CType(m_OrderTypeItems.Values(0), lbDataAccessHelper.lbnDataAccess.TKeyValue(Of Integer)).Key
         ' Parentheses keep the OR from binding to conditions joined around it.
         Case Is = 2 : Return "(" & sAliasWithComma & "OrderType=" & CType(m_OrderTypeItems.Values(0), lbDataAccessHelper.lbnDataAccess.TKeyValue(Of Integer)).Key _
-        & " or OrderType=" & CType(m_OrderTypeItems.Values(1), lbDataAccessHelper.lbnDataAccess.TKeyValue(Of Integer)).Key & ")"
+        & " or " & sAliasWithComma & "OrderType=" & CType(m_OrderTypeItems.Values(1), lbDataAccessHelper.lbnDataAccess.TKeyValue(Of Integer)).Key & ")"
         Case Else : Return sAliasWithComma & "OrderType in (" & m_OrderTypeItems.GetWhereKeyList & ")"
       End Select
     End Function
