@@ -39,7 +39,7 @@ Public Class CBobiFormatTbl : Inherits TVIPCardTable
         Return Nothing
     End Function
     Public Overrides Function NewTable() As lbDataAccessHelper.lbnDataAccess.TTableBase
-        Return New VIPCardLibrary.Sales.Order.CSalesTotalFormatTbl(Me.App)
+        Return New CBobiFormatTbl(Me.App)
     End Function
 
 End Class
