@@ -27,16 +27,14 @@ Public Class COtherParams
     <Description("计次消费单位"), Browsable(True), Category("Main")> _
     Public Property 计次消费单位() As String
         Get
-            Return CStr(ParamRecord.MM_HasStoreConsumePwd)
+            Return ParamRecord.QT_CountConsumeUnitText
         End Get
         Set(ByVal Value As String)
-            ' Value must parse as a number. Non-numeric text throws InvalidCastException, and a
-            ' number outside 0 to 255 throws OverflowException at CByte. Text such as "2.5"
-            ' differs from a stored 2 as a Double, yet CByte rounds it to even and stores 2 again,
-            ' while Changed is still set.
-            If ParamRecord.MM_HasStoreConsumePwd <> CDbl(Value) Then
-                ParamRecord.MM_HasStoreConsumePwd = CByte(Value)
-                ParamRecord.Table.Fields("MM_HasStoreConsumePwd").Value = Value
+            ' The text is stored as given. The comparison follows the project's Option Compare
+            ' setting.
+            If ParamRecord.QT_CountConsumeUnitText <> Value Then
+                ParamRecord.QT_CountConsumeUnitText = Value
+                ParamRecord.Table.Fields("QT_CountConsumeUnitText").Value = Value
                 Changed = lbeYesNo.Yes
             End If
         End Set

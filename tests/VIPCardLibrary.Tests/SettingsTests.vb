@@ -33,7 +33,10 @@ Public Class SettingsTests
         oRec.AuthorizeParams.员工提成 = lbeYesNo.是
         oRec.EnableSimplePayMode = True                     ' bit 1 of the same byte goes out with it
         oRec.AuthorizeParams.SubmitExtend()
+        oRec.OtherParams.计次消费单位 = "次"
+        oRec.OtherParams.SubmitExtend()
         Dim oBack = SettingsReadCore(oApp)
+        Assert.Equal("次", oBack.OtherParams.计次消费单位)
         Assert.Equal(30.0F, oBack.CD_ReserveTimeBeforeFailed)
         Assert.Equal("现金", oBack.XF_PaymentName)
         Assert.True(oBack.EnableEmployeeMention)
