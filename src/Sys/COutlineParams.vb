@@ -89,12 +89,12 @@ Public Class COutlineParams
     <Description("窗口背景颜色"), Browsable(True), Category("Main")> _
     Public Property 窗口背景颜色() As System.Drawing.Color
         Get
-            Return System.Drawing.Color.FromArgb(ParamRecord.QT_FormBackColor)
+            Return System.Drawing.Color.FromArgb(ParamRecord.OT_FormBackColor)
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            If Not Color.FromArgb(ParamRecord.QT_FormBackColor).Equals(Value) Then
-                ParamRecord.QT_FormBackColor = Value.ToArgb
-                ParamRecord.Table.Fields("QT_FormBackColor").Value = Value.ToArgb
+            If Not Color.FromArgb(ParamRecord.OT_FormBackColor).Equals(Value) Then
+                ParamRecord.OT_FormBackColor = Value.ToArgb
+                ParamRecord.Table.Fields("OT_FormBackColor").Value = Value.ToArgb
                 Changed = lbeYesNo.Yes
             End If
         End Set
