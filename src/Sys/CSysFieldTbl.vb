@@ -132,13 +132,13 @@ Public Class CSysFieldTbl
     Public Overrides Sub SetLineNumbers()
         Dim i As Integer
         Dim oSysFieldRecord As CSysFieldRecord
-        ' Renumbers FieldID as 1 to n in row order, so three rows become 1, 2 and 3. FieldPosition
+        ' Renumbers FieldPosition as 1 to n in row order, so three rows become 1, 2 and 3. FieldID
         ' is left unchanged.
         For i = 0 To Rows.UBound
             oSysFieldRecord = Rows(i)
-            ' Because FieldName is built from FieldID, renumbering also changes the column name
-            ' each row maps to, for example Field5 becoming Field2.
-            oSysFieldRecord.FieldID = i + 1
+            ' FieldName is built from FieldID, so keeping FieldID keeps the column name each row
+            ' maps to.
+            oSysFieldRecord.FieldPosition = i + 1
         Next
     End Sub
 
