@@ -100,8 +100,9 @@ Public Class CMsgCostTbl
             Dim oFields = Me.Table.Fields
             If bRecordToField = True Then
                 With Me
-                    ' Only LineNbr of the key is synced. RegisterID is never copied in either
+                    ' Both RegisterID and LineNbr of the key are synced in either
                     ' direction.
+                    oFields.Item("RegisterID").Value = Me.RegisterID
                     oFields.Item("LineNbr").Value = Me.LineNbr
 
                     oFields.Item("TypeText").Value = Me.TypeText
@@ -112,6 +113,7 @@ Public Class CMsgCostTbl
                 End With
             Else
                 With Me
+                    .RegisterID = oFields.Item("RegisterID").Value
                     .LineNbr = oFields.Item("LineNbr").Value
 
 
