@@ -78,9 +78,14 @@ Public MustInherit Class TAutoTaskBase
                             sBakCmd = GetBackupCmd(sDestFile)
                             ' Blocks for at most 5 * 60 * 1000 = 300000 ms while gbak runs.
                             Dim nWaitTimeMS As Integer = 5 * 60 * 1000
-                            Shell(sBakCmd, AppWinStyle.MinimizedFocus, True, nWaitTimeMS)
+                            Dim nShellResult As Integer = Shell(sBakCmd, AppWinStyle.MinimizedFocus, True, nWaitTimeMS)
+                            If nShellResult <> 0 OrElse Not IO.File.Exists(sDestFile) OrElse IO.File.GetLastWriteTime(sDestFile) < dNow Then
+                                Throw New Exception("gbak backup did not complete")
+                            End If
                         Case Else
-                            OnMakeZipBackup(sSourFile, sDestFile)
+                            If Not OnMakeZipBackup(sSourFile, sDestFile) Then
+                                Throw New Exception("zip backup did not complete")
+                            End If
                     End Select
                     ' A success history row is written only on multi-PC installs, and IsOK is left
                     ' Null there. The result is then that row's submit result.
@@ -227,7 +232,7 @@ Public MustInherit Class TAutoTaskBase
                     ' in bak or zip counts, not only files written here.
                     If StrComp(Right(sFileName, 3), sExt, vbTextCompare) = 0 Then
                         lFileDate = pFileNameToLDate(sFileName)
-                        If lFileDate <= lBakDate Then
+                        If lFileDate > 0 AndAlso lFileDate <= lBakDate Then
                             Kill(sFileName)
                         End If
                     End If
@@ -241,7 +246,7 @@ Public MustInherit Class TAutoTaskBase
                     sFileName = aFiles(i)
                     If StrComp(Right(sFileName, 3), sExt, vbTextCompare) = 0 Then
                         lFileDate = pFileNameToLDate(sFileName)
-                        If lFileDate <= lBakDate Then
+                        If lFileDate > 0 AndAlso lFileDate <= lBakDate Then
                             Kill(sFileName)
                         End If
                     End If

@@ -137,7 +137,7 @@ Public Class SettingsTests
         Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "vipcard-bak-" & Guid.NewGuid().ToString("N"))
         Dim oApp = SettingsAppInFolder(sDir)
         Dim sBak As String = IO.Path.Combine(sDir, "Bak")
-        Dim aFiles() As String = {SettingsDay(-8, ".zip"), SettingsDay(-7, ".zip"), SettingsDay(-6, ".zip"), SettingsDay(-61, ".bak"), SettingsDay(-59, ".bak"), "notes.txt"}
+        Dim aFiles() As String = {SettingsDay(-8, ".zip"), SettingsDay(-7, ".zip"), SettingsDay(-6, ".zip"), SettingsDay(-61, ".bak"), SettingsDay(-59, ".bak"), "notes.txt", "notes.zip"}
         For Each sFile As String In aFiles
             IO.File.WriteAllText(IO.Path.Combine(sBak, sFile), "x")
         Next
