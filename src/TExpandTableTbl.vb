@@ -171,8 +171,9 @@ Public MustInherit Class TExpandTableTbl
                         AddHandler sl_oTextEditor.WriteFileBodyEvent, AddressOf OnImageFileID_WriteFileBodyEvent
                     End If
                     sl_oControl.Name = oField.Name
-                    ' When the mode matches no case, nRowCount, nColCount and sl_nEditorHeight
-                    ' keep the previous field's values.
+                    ' When the mode matches no case, nRowCount and nColCount keep the previous
+                    ' field's values.
+                    sl_nEditorHeight = 0
                     Select Case oSysField.EditorHeightMode
                         Case Sys.lbeEditorHeightMode.CustomHeigth
                             sl_nEditorHeight = oSysField.EditorHeight
@@ -203,6 +204,7 @@ Public MustInherit Class TExpandTableTbl
                                 sl_nEditorWidth = oSysField.EditorWidth
                             End If
                             nColCount = CInt(sl_nEditorWidth \ sl_oFmt.ColumnWidth)
+                            If nColCount < 1 Then nColCount = 1
                         Case Sys.lbeEditorWidthMode.Occupy1Col
                             nColCount = 1
                         Case Sys.lbeEditorWidthMode.Occupy2Col
@@ -255,7 +257,7 @@ lab_exit:
             For sl_nIndex As Integer = 0 To .UBound
                 oField = .Item(sl_nIndex)
                 If oField.HasBindedControl Then
-                    If TypeOf oField.BindedControl.FormControl Is CtlPictureBox Then
+                    If TypeOf oField.BindedControl.FormControl Is CtlTextEditor Then
                         sl_oTextEditor = oField.BindedControl.FormControl
                         If sl_oTextEditor.EditorType = lbeEditorType.ImageFileID Then
                             RemoveHandler sl_oTextEditor.ReadFileBodyEvent, AddressOf OnImageFileID_ReadFileBodyEvent
