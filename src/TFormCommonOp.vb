@@ -30,7 +30,7 @@ Public Class TFormCommonOp
             Case System.Windows.Forms.Keys.F10
             Case System.Windows.Forms.Keys.Escape
                 ' Answering No leaves the form open. F10 is matched but does nothing.
-                If MsgBox("要退出吗？", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, m_App.MsgBoxTitle) = MsgBoxResult.Yes Then
+                If QuiryWhenExit <> Enums.lbeYesNo.是 OrElse MsgBox("要退出吗？", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, m_App.MsgBoxTitle) = MsgBoxResult.Yes Then
                     m_Form.Close()
                 End If
         End Select
