@@ -87,9 +87,12 @@ Public MustInherit Class TVIPCardTable
             ' SELECT * requires the _HIS table to have the same columns in the same order.
             sSQL = DB.InsertHead & " " & TableName_His & " " & DB.SelectHead & " * from " & TableName & " " & sWhereDelete
             DB.NonQuery(sSQL, CommandType.Text, Nothing)
+            If DB.Errors.Count() > 0 Then
+                Return False
+            End If
             sSQL = DB.DeleteHead & " " & TableName & " " & sWhereDelete
             DB.NonQuery(sSQL, CommandType.Text, Nothing)
-            ' Errors from the copy and the delete are checked together, only after both have run.
+            ' The delete runs only if the copy raised no error; errors from the delete are checked here.
             Return DB.Errors.Count() < 1
         End If
         Return False

@@ -35,6 +35,11 @@ Public Class HousekeepingTests
         Assert.True(oTbl.BackupAndDelete(Now.AddHours(-1), Now.AddHours(1)))
         Assert.Equal("11box,11kg", Units(oApp, "Prod_Unit_HIS"))
         Assert.Equal("12pcs", Units(oApp))
+        ' Without the history table nothing is deleted.
+        AddUnit(oTbl, "mm")
+        oApp.DB.ExecSql("drop table Prod_Unit_HIS")
+        Assert.False(oTbl.BackupAndDelete(Now.AddHours(-1), Now.AddHours(1)))
+        Assert.Equal("11mm,12pcs", Units(oApp))
 
         AddUnit(oTbl, "m")
         Assert.True(oTbl.DeleteByDateRange(Now.AddDays(-3), Now.AddDays(-2)))
