@@ -67,7 +67,7 @@ Public MustInherit Class TWithShopMainTbl
             s = FdPrefix & "ShopID=" & m_PointedShopID
         End If
         If (Not App.CurrentUser Is Nothing) Then
-            s = App.CurrentUser.LoginUserWhereSegment(Me.TableAlias)
+            s = MergeWhere_And(s, App.CurrentUser.LoginUserWhereSegment(Me.TableAlias))
         End If
         Return MergeWhere_And(MyBase.OnGetWhereSegment_SelectAll, s)
     End Function
@@ -120,6 +120,7 @@ Public Class TWithShopMainRecord
                 ShopID = oFields("ShopID").Value
                 ParentShopID = oFields("ParentShopID").Value
             End If
+            If oFields.ContainsKey("ShopOwnerUserID") Then ShopOwnerUserID = oFields("ShopOwnerUserID").Value
         End If
     End Sub
 
@@ -206,7 +207,7 @@ Public MustInherit Class TWithShopTbl
             s = FdPrefix & "ShopID=" & m_PointedShopID
         End If
         If (Not App.CurrentUser Is Nothing) Then
-            s = App.CurrentUser.LoginUserWhereSegment(Me.TableAlias)
+            s = MergeWhere_And(s, App.CurrentUser.LoginUserWhereSegment(Me.TableAlias))
         End If
         Return MergeWhere_And(MyBase.OnGetWhereSegment_SelectAll, s)
     End Function
@@ -350,6 +351,7 @@ Public Class TWithShopDetailRecord
                 ShopID = oFields("ShopID").Value
                 ParentShopID = oFields("ParentShopID").Value
             End If
+            If oFields.ContainsKey("ShopOwnerUserID") Then ShopOwnerUserID = oFields("ShopOwnerUserID").Value
         End If
     End Sub
 
