@@ -109,7 +109,11 @@ Public NotInheritable Class frmCommProgressBar
             ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) _
             Handles BackgroundWorker1.RunWorkerCompleted
         ' Runs when the task ends, whether it finished, threw or was cancelled.
-        Pb.Value = Pb.Maximum
+        If e.Error IsNot Nothing Then
+            MessageBox.Show(Me, e.Error.Message)
+        Else
+            Pb.Value = Pb.Maximum
+        End If
         Me.Close()
     End Sub
 
