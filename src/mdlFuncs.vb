@@ -147,6 +147,7 @@ Module mdlFuncs
             Case Else
                 Return IEStockCode
         End Select
+        If Not bValid Then Return IEStockCode
         For i = 1 To Len(sCode)
             sChar = UCase(Mid(sCode, i, 1))
             nAsc = Asc(sChar)
