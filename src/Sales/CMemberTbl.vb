@@ -99,7 +99,7 @@ Public Class CMemberTbl
             With App.CurrentUser
                 If Not (.IsRegistryUser OrElse .IsShopOwner) Then
                     Dim sShops As String = .GetManagedShopWhereList()
-                    If Len(sShops) > 0 Then sWhere = MergeWhere_And(sWhere, FdPrefix & "ShopID in (" & sShops & ")")
+                    sWhere = MergeWhere_And(sWhere, If(Len(sShops) > 0, FdPrefix & "ShopID in (" & sShops & ")", "1=0"))
                 End If
             End With
         End If
