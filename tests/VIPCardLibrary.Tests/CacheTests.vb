@@ -28,7 +28,7 @@ Public Class CacheTests
     End Function
 
     <Fact>
-    Public Sub J32_CacheGroupsRegisterTheirTablesAndBuildThemByName()
+    Public Sub CacheGroupsRegisterTheirTablesAndBuildThemByName()
         Dim oApp = NewLoggedOnApp()
         Dim oMgr = NewCacheManager()
         Assert.Equal("|Human|Partition|Sales|Sys|Prod|Purch|VIP||Doc", String.Join("|", oMgr.Groups.Select(Function(g) g.GroupName)))
@@ -58,7 +58,7 @@ Public Class CacheTests
     End Function
 
     <Fact>
-    Public Sub J33_SynchronizeBringsRowsChangedAndDeletedInTheWindowIntoTheCache()
+    Public Sub SynchronizeBringsRowsChangedAndDeletedInTheWindowIntoTheCache()
         Dim oServer = NewLoggedOnApp(), oCache = NewCacheApp()
         Assert.True(oCache.IsCacheApp() AndAlso Not oServer.IsCacheApp())
         Dim oMgr = NewCacheManager()
@@ -100,7 +100,7 @@ Public Class CacheTests
     End Sub
 
     <Fact>
-    Public Sub J33_TheCacheAppPutsRowsToTheRecycleBinWithoutVetoes()
+    Public Sub TheCacheAppPutsRowsToTheRecycleBinWithoutVetoes()
         Dim oServer = NewLoggedOnApp(), oCache = NewCacheApp()
         Dim oType As CWKTypeTbl.CWKTypeTblRecord = New CWKTypeTbl(oServer, False).NewRecord(lbeRecordState.NewAdd)
         oType.PosiName = "技师"
@@ -134,7 +134,7 @@ Public Class CacheTests
 
     ''' <summary>Rule top-ups of 1000 (first 200, then 50 every 30 days, 3 times) stored 40 and 5 days back.</summary>
     <Fact>
-    Public Sub J31_AutoTasksGiveTheRuleTopUpsLaterGifts()
+    Public Sub AutoTasksGiveTheRuleTopUpsLaterGifts()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade As Sales.CMemberGradeTbl.CMemberGradeRecord = New Sales.CMemberGradeTbl(oApp).NewRecord(lbeRecordState.NewAdd)
         oGrade.GradeName = "金卡"

@@ -3,7 +3,7 @@ Imports VIPCardLibrary
 Public Class CommonDialogTests
 
     <Fact>
-    Public Sub J19_ProgressBarRunsTheDelegateWithItsArgumentAndCloses()
+    Public Sub ProgressBarRunsTheDelegateWithItsArgumentAndCloses()
         Dim frm As New frmCommProgressBar
         Dim oSeen As Object = Nothing
         Dim bShownWhileRunning As Boolean
@@ -20,7 +20,7 @@ Public Class CommonDialogTests
     End Sub
 
     <Fact>
-    Public Sub J20_PasswordDialogAcceptsOnlyTheExactPassword()
+    Public Sub PasswordDialogAcceptsOnlyTheExactPassword()
         Dim frm As New frmCommPwdValid("s3cret")
         frm.Show()
         Dim txt As TextBox = frm.Controls.Find("txtPassword", True)(0)

@@ -23,7 +23,7 @@ Public Class HousekeepingTests
     End Function
 
     <Fact>
-    Public Sub J01_HousekeepingTouchesOnlyTheCurrentMerchant()
+    Public Sub HousekeepingTouchesOnlyTheCurrentMerchant()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUnitTbl(oApp), oOther As New CUnitTbl(oApp)
         oOther.ChangeRegisterID(12)
@@ -70,7 +70,7 @@ Public Class HousekeepingTests
     End Function
 
     <Fact>
-    Public Sub J02_RecycleBinPutRestorePurge()
+    Public Sub RecycleBinPutRestorePurge()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUnitTbl(oApp)
         Dim oBox = AddUnit(oTbl, "box"), oKg = AddUnit(oTbl, "kg")
@@ -104,7 +104,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J03_RestoreMaxIDRaisesTheCounterAndResetToZero()
+    Public Sub RestoreMaxIDRaisesTheCounterAndResetToZero()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUnitTbl(oApp)
         AddUnit(oTbl, "box") : AddUnit(oTbl, "kg")
@@ -122,7 +122,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J05_BatchSubmitStopsAtTheFirstFailure()
+    Public Sub BatchSubmitStopsAtTheFirstFailure()
         Dim oApp = NewLoggedOnApp()
         Dim oUnits As New CUnitTbl(oApp), oSettings As New Sales.CSettingTbl(oApp)
         Dim NewUnit = Function(s As String) As CUnitTbl.CUnitRecord
@@ -163,7 +163,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J06_WorkstationFileWrittenAndReadBack()
+    Public Sub WorkstationFileWrittenAndReadBack()
         WithStartupFiles(
             Sub()
                 Dim oApp = NewApp()
@@ -189,7 +189,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J07_ProgramFoldersAndIniFile()
+    Public Sub ProgramFoldersAndIniFile()
         WithStartupFiles(
             Sub()
                 Dim sPath = IO.Path.Combine(IO.Path.GetTempPath(), "vipcard-i6-" & Guid.NewGuid().ToString("N"))
@@ -238,7 +238,7 @@ Public Class HousekeepingTests
     End Function
 
     <Fact>
-    Public Sub J08_FormStateStoredAndRestored()
+    Public Sub FormStateStoredAndRestored()
         WithStartupFiles(
             Sub()
                 Dim oApp = NewApp()
@@ -268,7 +268,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J08_EscapeAsksBeforeClosing()
+    Public Sub EscapeAsksBeforeClosing()
         Dim oApp = NewApp()
         Dim oForm As New KeyFormI6
         Dim oOp As New TFormCommonOp(oApp, oForm)
@@ -292,7 +292,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J08_SettingsPerUserFormTabAndControl()
+    Public Sub SettingsPerUserFormTabAndControl()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New Sales.CSettingTbl(oApp)
         Dim Store = Function(sForm As String, nTab As Integer, sControl As String, sValue As String) As Boolean
@@ -324,7 +324,7 @@ Public Class HousekeepingTests
     End Class
 
     <Fact>
-    Public Sub J14_EnquiriesAndUniquenessPerMerchant()
+    Public Sub EnquiriesAndUniquenessPerMerchant()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUnitTbl(oApp), oOther As New CUnitTbl(oApp)
         oOther.ChangeRegisterID(12)
@@ -351,7 +351,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub J13_UserDefinedFieldsMakeTableAndEditors()
+    Public Sub UserDefinedFieldsMakeTableAndEditors()
         Dim oApp = NewLoggedOnApp()
         Dim oSys As New Sys.CSysTableTbl(oApp)
         Dim oDef = CType(oSys.NewRecord(lbeRecordState.NewAdd), Sys.CSysTableTbl.CSysTableRecord)

@@ -3,7 +3,7 @@ Imports VIPCardLibrary
 Public Class IDGeneratorTests
 
     <Fact>
-    Public Sub J03_IDsCountPerMerchantTableAndField()
+    Public Sub IDsCountPerMerchantTableAndField()
         Dim oApp = NewApp()
         OpenNewMerchant(oApp, "shop-a", 11)
         Assert.Equal(New Long() {1, 2, 3}, {CIDGeneratorTbl.gGenerateID(oApp, "Prod_Unit", "UnitID"),

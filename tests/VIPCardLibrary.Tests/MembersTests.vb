@@ -88,7 +88,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J46_AutoUpgradeMovesGradeDeductsPointsAndWritesHistory()
+    Public Sub AutoUpgradeMovesGradeDeductsPointsAndWritesHistory()
         Dim oApp = NewLoggedOnApp()
         For Each r In {New Short() {1, 100, 2, 50}, New Short() {3, 500, 4, 0}}
             Dim oRule As CMemberUpgradeTbl.CMemberUpgradeTblRecord = New CMemberUpgradeTbl(oApp).NewRecord(lbeRecordState.NewAdd)
@@ -120,7 +120,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J51_MemberReportsReturnTheMembersAndHistories()
+    Public Sub MemberReportsReturnTheMembersAndHistories()
         Dim oApp = NewLoggedOnApp()
         Dim oA = MbrAdd(oApp, "R1"), oB = MbrAdd(oApp, "R2")
         oA.Birthday = DateSerial(1992, Today.Month, Today.Day)
@@ -159,7 +159,7 @@ Public Class MembersTests
 
     ''' <summary>Days to a birthday count to the next one: next year's once this year's has passed.</summary>
     <Fact>
-    Public Sub J51_BirthdayDaysCountToTheNextBirthday()
+    Public Sub BirthdayDaysCountToTheNextBirthday()
         Dim oApp = NewLoggedOnApp()
         For Each d In {Today.AddDays(5), Today.AddDays(-1)}
             Dim oM = MbrAdd(oApp, Format(d, "MMdd"))
@@ -175,7 +175,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J52_BirthdayWindowOverTheView()
+    Public Sub BirthdayWindowOverTheView()
         Dim oApp = NewLoggedOnApp()
         For Each d In {#12/30/1985#, #1/2/1990#, #1/10/1990#, #12/28/1980#}
             Dim oM = MbrAdd(oApp, Format(d, "MMdd"))
@@ -194,7 +194,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J53_TeamOfIntroducedMembersWithPeriodTotals()
+    Public Sub TeamOfIntroducedMembersWithPeriodTotals()
         Dim oApp = NewLoggedOnApp()
         Dim oA = MbrAdd(oApp, "T1"), oB = MbrAdd(oApp, "T2", 1, 1), oC = MbrAdd(oApp, "T3", 1, 1)
         Dim oD = MbrAdd(oApp, "T4", 1, 2), oE = MbrAdd(oApp, "T5", 1, 4)
@@ -215,7 +215,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J54_CallInHistoryPerMemberAndView()
+    Public Sub CallInHistoryPerMemberAndView()
         Dim oApp = NewLoggedOnApp()
         Dim oA = MbrAdd(oApp, "P1"), oB = MbrAdd(oApp, "P2")
         For Each m In {oA, oA, oB}
@@ -231,7 +231,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J55_ShopBalancesThroughProceduresAndHistory()
+    Public Sub ShopBalancesThroughProceduresAndHistory()
         Dim oApp = NewLoggedOnApp()
         MbrShop(oApp, 2, "分店", 1)
         Dim oShop = MbrShopData(oApp, 2)
@@ -274,7 +274,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J55_ShopThatMustCoverItsBalanceIsRefusedAnOverdraw()
+    Public Sub ShopThatMustCoverItsBalanceIsRefusedAnOverdraw()
         Dim oApp = NewLoggedOnApp()
         ' the operating shop (made with the registrant) must cover what it gives out
         Dim oRec As CShopTbl.CShopRecord = New CShopTbl(oApp, False).NewRecord(lbeRecordState.Readonly)
@@ -295,7 +295,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J12_AppServiceTablesAndManualCardInput()
+    Public Sub AppServiceTablesAndManualCardInput()
         Dim oApp = NewLoggedOnApp()
         Dim oSvc = oApp.AppService
         Assert.Same(oSvc.MemberTbl, oSvc.Tables("Sales_Member"))
@@ -313,7 +313,7 @@ Public Class MembersTests
     End Sub
 
     <Fact>
-    Public Sub J17_MemberInfoPanelShowsTheMember()
+    Public Sub MemberInfoPanelShowsTheMember()
         Dim oApp = NewLoggedOnApp()
         MbrGrade(oApp, 2, "金卡", 95)
         Dim oM = MbrAdd(oApp, "V1", 2)

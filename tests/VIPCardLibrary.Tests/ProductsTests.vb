@@ -50,7 +50,7 @@ Public Class ProductsTests
     End Function
 
     <Fact>
-    Public Sub J63_ProductMasterAddFindStockDelete()
+    Public Sub ProductMasterAddFindStockDelete()
         Dim oApp = NewLoggedOnApp()
         Dim nCateg As Integer = AddCategory(oApp, "饮料", nSafety:=7)
         Dim oTbl As New CProductTbl(oApp, lbeProductType.Normal, False)
@@ -96,7 +96,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J65_StockMovesProductsSetItemsAndSubProducts()
+    Public Sub StockMovesProductsSetItemsAndSubProducts()
         Dim oApp = NewLoggedOnApp()
         Dim nCateg As Integer = AddCategory(oApp, "饮料")
         Dim oTbl As New CProductTbl(oApp)
@@ -153,7 +153,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J68_CategoryTreeUnitsAndProductSearch()
+    Public Sub CategoryTreeUnitsAndProductSearch()
         Dim oApp = NewLoggedOnApp()
         Dim nTop As Integer = AddCategory(oApp, "饮料"), nOther As Integer = AddCategory(oApp, "零食")
         Dim oRoot As CProductCategoryTbl.CProductCategoryRecord = New CProductCategoryTbl(oApp, True).NewRecord(lbeRecordState.ReadOnly)
@@ -206,7 +206,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J66_StockEnquiriesAndLowStockWarning()
+    Public Sub StockEnquiriesAndLowStockWarning()
         Dim oApp = NewLoggedOnApp()
         Dim nGoods As Integer = AddCategory(oApp, "饮料", nSafety:=7), nService As Integer = AddCategory(oApp, "洗车", eType:=lbeCategoryType.计次项目)
         Dim oTbl As New CProductTbl(oApp)
@@ -248,7 +248,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J67_PriceDiscountCommissionAndOverTimeRules()
+    Public Sub PriceDiscountCommissionAndOverTimeRules()
         Dim oApp = NewLoggedOnApp()
         Dim nCateg As Integer = AddCategory(oApp, "美发")
         Dim oTbl As New CProductTbl(oApp)
@@ -300,7 +300,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J69_GiftsByCategoryValidityAndExchangedStock()
+    Public Sub GiftsByCategoryValidityAndExchangedStock()
         Dim oApp = NewLoggedOnApp()
         Dim oCategTbl As New CGiftCategoryTbl(oApp)
         oCategTbl.LoadFromTable()
@@ -347,7 +347,7 @@ Public Class ProductsTests
     End Sub
 
     <Fact>
-    Public Sub J70_VendorsPaymentsAndPurchaseOrders()
+    Public Sub VendorsPaymentsAndPurchaseOrders()
         Dim oApp = NewLoggedOnApp()
         Dim oVendorTbl As New VIPCardLibrary.Purchase.CVendorTbl(oApp, lbeVendorType.Vendor, True)
         Dim AddVendor = Function(oTbl As VIPCardLibrary.Purchase.CVendorTbl, sName As String)
@@ -419,7 +419,7 @@ Public Class ProductsTests
     End Class
 
     <Fact>
-    Public Sub J64_ImportProductsFromSheet()
+    Public Sub ImportProductsFromSheet()
         Dim oApp = NewLoggedOnApp()
         Dim oSheet As New CMemorySheet
         oSheet.SetRow(1, "商品导入")
@@ -484,7 +484,7 @@ Public Class ProductsTests
     End Class
 
     <Fact>
-    Public Sub J73_ExportGridToSheet()
+    Public Sub ExportGridToSheet()
         Dim oApp = NewLoggedOnApp()
         Dim nCateg As Integer = AddCategory(oApp, "饮料")
         Dim oTbl As New CProductTbl(oApp)

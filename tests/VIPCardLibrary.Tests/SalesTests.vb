@@ -7,7 +7,7 @@ Imports VIPCardLibrary.Products
 Imports VIPCardLibrary.HumanResources
 Imports VIPCardLibrary.Formulas
 
-''' <summary>Sales orders through the order formulas (J34-J36) and the order tables and reports (J47-J50).</summary>
+''' <summary>Sales orders through the order formulas and the order tables and reports.</summary>
 Public Class SalesTests
 
 #Region "Helpers"
@@ -79,7 +79,7 @@ Public Class SalesTests
 #End Region
 
     <Fact>
-    Public Sub J34_SellProductsToMember()
+    Public Sub SellProductsToMember()
         Dim oApp = NewLoggedOnApp()
         Dim nShop As Integer = oApp.OpShopID
         Dim oGrade As CMemberGradeTbl.CMemberGradeRecord = New CMemberGradeTbl(oApp).NewRecord(lbeRecordState.NewAdd)
@@ -115,7 +115,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J36_SellServiceCounts()
+    Public Sub SellServiceCounts()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "2001")
         Dim oCut = NewProduct(oApp, "C", 30, 0)
@@ -139,7 +139,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J35_ConsumePrepaidCounts()
+    Public Sub ConsumePrepaidCounts()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "3001")
         Dim oCut = NewProduct(oApp, "C", 30, 0)
@@ -162,7 +162,7 @@ Public Class SalesTests
 
     ''' <summary>Shop factor, whole-order rule, rounding-off, walk-in customers, manual discount; no commission or introducer points without the licensed functions.</summary>
     <Fact>
-    Public Sub J34_OrderRules()
+    Public Sub OrderRules()
         Dim oApp = NewLoggedOnApp()
         Dim oParam As CShopParameterTbl.CShopParameterRecord = New CShopParameterTbl(oApp, False, oApp.OpShopID).NewRecord(lbeRecordState.NewAdd)
         oParam.ShopDiscountFactor = 80 : oParam.AllowWholeOrderRule = 1 : oParam.BirthdayDiscountFactor = 50
@@ -213,7 +213,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J47_OrderHeaderTable()
+    Public Sub OrderHeaderTable()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001"), oOther = NewMember(oApp, "1002")
         Dim oA = NewProduct(oApp, "A", 100, 0)
@@ -262,7 +262,7 @@ Public Class SalesTests
 
     ''' <summary>Two orders of one day keep their own 16-digit numbers, and each is found again by it.</summary>
     <Fact>
-    Public Sub J47_OrderNumbersOfOneDay()
+    Public Sub OrderNumbersOfOneDay()
         Dim oApp = NewLoggedOnApp()
         Dim oM1 = NewMember(oApp, "1001"), oM2 = NewMember(oApp, "1002")
         Dim oA = NewProduct(oApp, "A", 80, 0), oB = NewProduct(oApp, "B", 30, 0)
@@ -279,7 +279,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J48_HeldOrder()
+    Public Sub HeldOrder()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0)
@@ -306,7 +306,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J49_ShowOneOrder()
+    Public Sub ShowOneOrder()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0), oB = NewProduct(oApp, "B", 50, 0), oWorker = NewWorker(oApp, "07")
@@ -329,7 +329,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J50_SalesReports()
+    Public Sub SalesReports()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = NewMember(oApp, "1001")
         Dim oA = NewProduct(oApp, "A", 100, 0), oB = NewProduct(oApp, "B", 50, 0)

@@ -23,7 +23,7 @@ Public Class SettingsTests
     End Function
 
     <Fact>
-    Public Sub J23_AGroupSubmitsOnlyItsColumnsAndTheFlagBits()
+    Public Sub AGroupSubmitsOnlyItsColumnsAndTheFlagBits()
         Dim oApp = NewLoggedOnApp()
         Dim oRec = SettingsCoreRow(oApp)
         oRec.PlaceParams.预定过期保留时间 = 30
@@ -46,7 +46,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J22_FormSavesOnSwitchApplyAndClose()
+    Public Sub FormSavesOnSwitchApplyAndClose()
         Dim oApp = NewLoggedOnApp()
         SettingsCoreRow(oApp)
         Dim nRaised As Integer = 0
@@ -111,7 +111,7 @@ Public Class SettingsTests
     End Function
 
     <Fact>
-    Public Sub J24_ZipBackupIsRecordedAndRestores()
+    Public Sub ZipBackupIsRecordedAndRestores()
         Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "vipcard-bak-" & Guid.NewGuid().ToString("N"))
         Dim oApp = SettingsAppInFolder(sDir)
         Dim sBak As String = IO.Path.Combine(sDir, "Bak")
@@ -133,7 +133,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J24_OverdueBackupsOfTheModeAreCleared()
+    Public Sub OverdueBackupsOfTheModeAreCleared()
         Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "vipcard-bak-" & Guid.NewGuid().ToString("N"))
         Dim oApp = SettingsAppInFolder(sDir)
         Dim sBak As String = IO.Path.Combine(sDir, "Bak")
@@ -153,7 +153,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J25_RightsBackUpAndRestoreInOneTransaction()
+    Public Sub RightsBackUpAndRestoreInOneTransaction()
         Dim oApp = NewLoggedOnApp()
         For Each sRow As String In {"11, 1, 101", "11, 1, 102", "12, 1, 101"}
             oApp.DB.ExecSql("insert into VIP_GroupNavigates (RegisterID, GroupID, FuncID) values (" & sRow & ")")
@@ -171,7 +171,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J26_EachLogonIsNumberedAndStamped()
+    Public Sub EachLogonIsNumberedAndStamped()
         Dim oApp = NewLoggedOnApp()
         Assert.False(oApp.Logon("shop-a", "0001", "wrong"))
         Assert.True(oApp.Logon("shop-a", "0001", "pw-shop-a"))
@@ -186,7 +186,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J27_DocumentsTemplatesAndImagesRoundTrip()
+    Public Sub DocumentsTemplatesAndImagesRoundTrip()
         Dim oApp = NewLoggedOnApp()
         Dim oHelp As CHelpInfoTbl.CHelpInfoRecord = New CHelpInfoTbl(oApp).NewRecord(lbeRecordState.Added)
         oHelp.ProfessionID = oApp.RegistryInfo.ProfessionID
@@ -248,7 +248,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J28_PrinterAndOwnerSettingsAreKeptPerMerchant()
+    Public Sub PrinterAndOwnerSettingsAreKeptPerMerchant()
         Dim oApp = NewLoggedOnApp()
         Dim oPrinter As CPrinterSetupTbl.CPrinterSetupRecord = New CPrinterSetupTbl(oApp).NewRecord(lbeRecordState.Added)
         oPrinter.PrintCategoryID = lbePrinterCateg.SmallTicket
@@ -280,7 +280,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J28_DeleteAllTasksTakesOwnAndSharedOnly()
+    Public Sub DeleteAllTasksTakesOwnAndSharedOnly()
         Dim oApp = NewLoggedOnApp()
         For Each nShared As Byte In {0, 0, 1}
             Dim oTask As CProgramTaskTbl.CProgramTaskRecord = New CProgramTaskTbl(oApp).NewRecord(lbeRecordState.Added)
@@ -297,7 +297,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J28_GridLayoutFromEnquiryAppliedAndRestored()
+    Public Sub GridLayoutFromEnquiryAppliedAndRestored()
         Dim oApp = NewLoggedOnApp()
         Dim oEnquiry As New CProgramTaskTbl(oApp, False)
         Dim aShown As List(Of String) = Enumerable.Range(0, oEnquiry.Fields.Count()).Select(Function(i) oEnquiry.Fields(i)).Where(Function(f) f.ShowInGrid).Select(Function(f) f.Name).ToList()
@@ -327,7 +327,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J29_MessagePriceAndPriceList()
+    Public Sub MessagePriceAndPriceList()
         Dim oApp = NewLoggedOnApp()
         Dim oSetting As CMsgSettingTbl.CMsgSettingRecord = New CMsgSettingTbl(oApp, True).NewRecord(lbeRecordState.Added)
         oSetting.MsgAccountNo = "acc-1"
@@ -357,7 +357,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J30_TasksRecipientsDetailsAndShopCredit()
+    Public Sub TasksRecipientsDetailsAndShopCredit()
         Dim oApp = NewLoggedOnApp()
         Dim oTask As CMsgTaskTbl.CMsgTaskRecord = New CMsgTaskTbl(oApp).NewRecord(lbeRecordState.Added)
         oTask.MsgTemplateID = 1
@@ -468,7 +468,7 @@ Public Class SettingsTests
     End Class
 
     <Fact>
-    Public Sub J09_J11_EditionFactsAndBranding()
+    Public Sub EditionFactsAndBranding()
         Dim oApp = NewLoggedOnApp()
         With oApp.VersionInfo
             Assert.Equal(1, .VersionNumber)
@@ -525,7 +525,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J71_JoinedUnionAndProgramObjects()
+    Public Sub JoinedUnionAndProgramObjects()
         Dim oApp = NewLoggedOnApp()
         OpenNewMerchant(oApp, "shop-b", 12)
         Dim oRegTbl As New CRegistryTbl(oApp)

@@ -5,7 +5,7 @@ Imports VIPCardLibrary.Sales
 Imports VIPCardLibrary.Sales.Order
 Imports VIPCardLibrary.Formulas
 
-''' <summary>J37-J45: storing value, top-ups, card sales, deposits, transfers, shop accounts, undo.</summary>
+''' <summary>Storing value, top-ups, card sales, deposits, transfers, shop accounts, undo.</summary>
 Public Class StoredValueTests
 
     Private Shared Function SvGrade(ByVal oApp As TCommonApplicationLib, Optional ByVal fPrice As Single = 0, Optional ByVal fInitValue As Single = 0, Optional ByVal fInitScore As Single = 0) As CMemberGradeTbl.CMemberGradeRecord
@@ -75,7 +75,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J37_StoreValueCreditsBalancePointsAndHistory()
+    Public Sub StoreValueCreditsBalancePointsAndHistory()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade = SvGrade(oApp)
         Dim oMember = SvMember(oApp, "A001", oGrade.MemberGradeID)
@@ -96,7 +96,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J38_QuickTopUpAndPointAdjustments()
+    Public Sub QuickTopUpAndPointAdjustments()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade = SvGrade(oApp)
         Dim oMember = SvMember(oApp, "A001", oGrade.MemberGradeID)
@@ -128,7 +128,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J39_RuleTopUpWritesRuleHistory()
+    Public Sub RuleTopUpWritesRuleHistory()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade = SvGrade(oApp)
         Dim oMember = SvMember(oApp, "A001", oGrade.MemberGradeID)
@@ -156,7 +156,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J40_FixedTermDepositOpenAndClose()
+    Public Sub FixedTermDepositOpenAndClose()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = SvMember(oApp, "A001", SvGrade(oApp).MemberGradeID)
         Dim oRule As CMemberInvestRuleTbl.CMemberInvestRuleRecord = New CMemberInvestRuleTbl(oApp).NewRecord(lbeRecordState.NewAdd)
@@ -189,7 +189,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J41_SellCardChargesGradePriceAndStartsBalance()
+    Public Sub SellCardChargesGradePriceAndStartsBalance()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade = SvGrade(oApp, 100, 50, 20)
         Dim oMember = SvMember(oApp, "A001", oGrade.MemberGradeID, False)
@@ -207,7 +207,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J42_TransferMovesBalanceAndPointsBetweenMembers()
+    Public Sub TransferMovesBalanceAndPointsBetweenMembers()
         Dim oApp = NewLoggedOnApp()
         Dim nGrade As Short = SvGrade(oApp).MemberGradeID
         Dim oFrom = SvMember(oApp, "A001", nGrade)
@@ -233,7 +233,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J43_ShopAccountTopUpAndDeduction()
+    Public Sub ShopAccountTopUpAndDeduction()
         Dim oApp = NewLoggedOnApp()
         Assert.True(SvShopChange(New CShopChangeDataFormula(SvShopData(oApp, 1), lbeShopDataType.StoredValue, lbeShopDataOpType.Increase), 1000))
         Dim oMsg As New CShopChangeDataFormula(SvShopData(oApp, 1), lbeShopDataType.StoredMsg, lbeShopDataOpType.Increase)
@@ -262,7 +262,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J44_ShopDataMovesBetweenParentAndChild()
+    Public Sub ShopDataMovesBetweenParentAndChild()
         Dim oApp = NewLoggedOnApp()
         Assert.True(SvShopChange(New CShopChangeDataFormula(SvShopData(oApp, 1), lbeShopDataType.StoredValue, lbeShopDataOpType.Increase), 1000))
 
@@ -296,7 +296,7 @@ Public Class StoredValueTests
     End Sub
 
     <Fact>
-    Public Sub J45_UndoStoredValueOrdersPutsTheCardBack()
+    Public Sub UndoStoredValueOrdersPutsTheCardBack()
         Dim oApp = NewLoggedOnApp()
         Dim oGrade = SvGrade(oApp, 100, 50, 20)
         Dim oMember = SvMember(oApp, "A001", oGrade.MemberGradeID)
@@ -361,7 +361,7 @@ Public Class StoredValueTests
     End Function
 
     <Fact>
-    Public Sub J45_UndoSalesAndCountOrdersPutsStockAndCountsBack()
+    Public Sub UndoSalesAndCountOrdersPutsStockAndCountsBack()
         Dim oApp = NewLoggedOnApp()
         Dim oMember = SvMember(oApp, "A001", SvGrade(oApp).MemberGradeID)
         Dim oProduct As Products.CProductTbl.CProductRecord = New Products.CProductTbl(oApp).NewRecord(lbeRecordState.NewAdd)

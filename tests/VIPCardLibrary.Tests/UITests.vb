@@ -53,7 +53,7 @@ Public Class UITests
     End Function
 
     <Fact>
-    Public Sub J15_ToolBarShowsTheUsersFunctionsAndRaisesThem()
+    Public Sub ToolBarShowsTheUsersFunctionsAndRaisesThem()
         Dim oApp = UIAppWithFuncs(101, 300, 301, 303)
         oApp.UR.AddFunc(500, 0, CFuncTypeList.Normal, "sysSaveAll", "全部保存").IsPublic = True
         oApp.UR.AddFunc(600, 0, CFuncTypeList.Normal, "sysHidden", "隐藏").Visible = False
@@ -96,7 +96,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J15_ToolBarOfAClerkFollowsGroupAndTrade()
+    Public Sub ToolBarOfAClerkFollowsGroupAndTrade()
         Dim oApp = UIAppWithFuncs(101, 300, 301, 400)
         UILogonClerk(oApp, "300,303,400")
         Dim oBar As New CtlToolBar
@@ -110,7 +110,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J16_MainMenuHelpTreeMenuManagerAndNavigation()
+    Public Sub MainMenuHelpTreeMenuManagerAndNavigation()
         Dim oApp = UIAppWithFuncs(101, 300, 301, 302, 303)
         UILogonClerk(oApp, "300,301,400")
         Using oForm As New Form
@@ -167,7 +167,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J17_MemberPanelEmptyAndBeforeInit()
+    Public Sub MemberPanelEmptyAndBeforeInit()
         Dim oApp = NewLoggedOnApp()
         Using oCtl As New CtlMemberInfo()
             Dim oRec As Sales.CMemberTbl.CMemberRecord = New Sales.CMemberTbl(oApp, False, False).NewRecord(lbeRecordState.Added)
@@ -194,7 +194,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J18_TitleBannersLayOutTheirImagesAndOpenTheURL()
+    Public Sub TitleBannersLayOutTheirImagesAndOpenTheURL()
         Dim sPath As String = Environment.GetEnvironmentVariable("PATH")
         Dim sOpened As String = UIFakeOpener()
         Dim oTitle As New CtlLtdTitle With {.LtdName = "Test Ltd", .LtdURL = "http://shop.example/a"}
@@ -233,7 +233,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J21_FormOpsAndTableLayout()
+    Public Sub FormOpsAndTableLayout()
         Using oForm As New Form With {.BackColor = Color.White}
             Dim oPanel As New Panel
             oPanel.Controls.Add(New TextBox)
@@ -261,7 +261,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J21_LabelHelpIsKeptPerFormAndApplied()
+    Public Sub LabelHelpIsKeptPerFormAndApplied()
         Dim oApp = NewLoggedOnApp()
         Dim NewForm = Function()
                           Dim f As New Form With {.Name = "frmUIHelp"}
@@ -290,7 +290,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub J21_WorkTypeTreeShowsShopsAndTheirWorkTypes()
+    Public Sub WorkTypeTreeShowsShopsAndTheirWorkTypes()
         Dim oApp = NewLoggedOnApp()
         Dim oShop As Sales.CShopTbl.CShopRecord = New Sales.CShopTbl(oApp, False).NewRecord(lbeRecordState.NewAdd)
         oShop.ShopID = 2 : oShop.ParentShopID = 1 : oShop.ShopName = "分店" : oShop.ShopOwnerUserID = 1

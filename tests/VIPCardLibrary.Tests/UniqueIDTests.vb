@@ -3,7 +3,7 @@ Imports VIPCardLibrary
 Public Class UniqueIDTests
 
     <Fact>
-    Public Sub J04_OrderIDsRiseAndCarryTimeAndLocation()
+    Public Sub OrderIDsRiseAndCarryTimeAndLocation()
         Dim nPrev As Long = 0
         For i As Integer = 1 To 50
             Dim nID As Long = TUniqueIDGenerator.gNewOrderID(3)
@@ -18,7 +18,7 @@ Public Class UniqueIDTests
     End Sub
 
     <Fact>
-    Public Sub J04_LongIDsAreDistinct()
+    Public Sub LongIDsAreDistinct()
         Dim oIDs As New HashSet(Of Long)
         For i As Integer = 1 To 1000
             Assert.True(oIDs.Add(TUniqueIDGenerator.gGenerateLongID()))

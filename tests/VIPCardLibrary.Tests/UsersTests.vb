@@ -35,7 +35,7 @@ Public Class UsersTests
     End Function
 
     <Fact>
-    Public Sub J71_J58_TopUserGroupAndShopThenLogon()
+    Public Sub TopUserGroupAndShopThenLogon()
         Dim oApp = NewLoggedOnApp("shop-a", 11)
         With oApp.CurrentUser
             Assert.Equal("0001", .WorkerNo)
@@ -55,7 +55,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J71_RegistrationAccountUniqueAndDeletableOnlyWhileNew()
+    Public Sub RegistrationAccountUniqueAndDeletableOnlyWhileNew()
         Dim oApp = NewApp()
         Dim oReg = OpenNewMerchant(oApp, "shop-a", 11)
         Dim oTbl As New CRegistryCacheTbl(oApp)
@@ -74,7 +74,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J58_J60_RightsAreTheGroupsAndTheProfessions()
+    Public Sub RightsAreTheGroupsAndTheProfessions()
         Dim oApp = NewLoggedOnApp()
         Dim oProf As CClientProfessionTbl.CClientProfessionRecord = New CClientProfessionTbl(oApp).NewRecord(lbeRecordState.NewAdd)
         oProf.SetRights(New Dictionary(Of Integer, Integer) From {{101, 101}, {102, 102}})
@@ -109,7 +109,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J58_AllLevelUsersAndShopsFollowTheParentUsers()
+    Public Sub AllLevelUsersAndShopsFollowTheParentUsers()
         Dim oApp = NewLoggedOnApp()
         UsersAddShop(oApp, 2, 2)
         Dim oOwner = UsersAddUser(oApp, "0105", 1, 2)
@@ -128,7 +128,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J59_UserShopListsAndAuthorizeCodes()
+    Public Sub UserShopListsAndAuthorizeCodes()
         Dim oApp = NewLoggedOnApp()
         Dim oData As CUsersDataTbl.CUsersDataRecord = New CUsersDataTbl(oApp, 1, False).NewRecord(lbeRecordState.NewAdd)
         oData.SetShopIDDict(New Dictionary(Of Integer, Integer) From {{3, 3}, {5, 5}})
@@ -150,7 +150,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J61_WorkTypeUsedByCommissionRowsCannotBeDeleted()
+    Public Sub WorkTypeUsedByCommissionRowsCannotBeDeleted()
         Dim oApp = NewLoggedOnApp()
         Dim oTypes As New CWKTypeTbl(oApp, False)
         Dim oType As CWKTypeTbl.CWKTypeTblRecord = oTypes.NewRecord(lbeRecordState.NewAdd)
@@ -174,7 +174,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J62_WorkerCommissionHistoryPerOrderAndTotals()
+    Public Sub WorkerCommissionHistoryPerOrderAndTotals()
         Dim oApp = NewLoggedOnApp()
         Dim oWorkers As New CWorkerTbl(oApp, False, oApp.CurrentUser, False)
         For Each sNo As String In {"W2", "W1"}
@@ -290,7 +290,7 @@ Public Class UsersTests
     End Class
 
     <Fact>
-    Public Sub J10_ServerAppKeepsTheClientMenuFileOfThisHost()
+    Public Sub ServerAppKeepsTheClientMenuFileOfThisHost()
         Dim oDB = NewApp().DB
         Dim oSvr As New UsersSvrApp(oDB)
         Assert.True(oSvr.ConnectToServer("") AndAlso oSvr.IsLogon() AndAlso oSvr.Logon("any", "any"))
@@ -310,7 +310,7 @@ Public Class UsersTests
     End Sub
 
     <Fact>
-    Public Sub J72_UDiskKeysAreKeptPerDriveSerial()
+    Public Sub UDiskKeysAreKeptPerDriveSerial()
         Dim oApp = NewLoggedOnApp()
         Dim oTbl As New CUDiskKeyTbl(oApp)
         Dim oStored As New List(Of Boolean)
