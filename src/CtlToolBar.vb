@@ -182,14 +182,14 @@ Public Class CtlToolBar
 
         ' Items without a Tag raise no event.
         If Not oItem.Tag Is Nothing Then
-            Dim oArgs As lbDataAccessHelper.lbnUserRight.CFuncExecArgs = New lbDataAccessHelper.lbnUserRight.CFuncExecArgs(oItem.Tag, CType(0, lbDataAccessHelper.lbnUserRight.lbeExecMethod))
+            Dim oArgs As lbDataAccessHelper.lbnUserRight.CFuncExecArgs = New lbDataAccessHelper.lbnUserRight.CFuncExecArgs(oItem.Tag, lbDataAccessHelper.lbnUserRight.lbeExecMethod.Normal)
             RaiseEvent ExecuteFunc(sender, oArgs)
         End If
     End Sub
     Private Sub OnSelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim oTSCB As System.Windows.Forms.ToolStripComboBox = sender
         If Not oTSCB.Tag Is Nothing Then
-            Dim oArgs As lbDataAccessHelper.lbnUserRight.CFuncExecArgs = New lbDataAccessHelper.lbnUserRight.CFuncExecArgs(oTSCB.Tag, CType(0, lbDataAccessHelper.lbnUserRight.lbeExecMethod))
+            Dim oArgs As lbDataAccessHelper.lbnUserRight.CFuncExecArgs = New lbDataAccessHelper.lbnUserRight.CFuncExecArgs(oTSCB.Tag, lbDataAccessHelper.lbnUserRight.lbeExecMethod.Normal)
             oArgs.ComboBoxSelectedIndex = oTSCB.SelectedIndex
             oArgs.ParamValue = oTSCB.Text
             If oArgs.Func.HasComboBoxFillItems Then

@@ -163,7 +163,7 @@ Namespace Formulas
             If oDetailTbl IsNot Nothing Then
                 For i = 0 To oDetailTbl.Rows.UBound
                     oDetailRecord = CType(oDetailTbl.Rows(i), CSalesOrderDetailTbl.CSalesOrderDetailRecord)
-                    oInventoryRecord = CType(oInventoryTbl.NewRecord(CType(4, lbeRecordState)), CMemberProductInventoryTbl.CMemberProductInventoryRecord)
+                    oInventoryRecord = CType(oInventoryTbl.NewRecord(lbeRecordState.ReadOnly), CMemberProductInventoryTbl.CMemberProductInventoryRecord)
                     oInventoryRecord.ProductID = oDetailRecord.ProductID
                     ' Always a deduction whatever the sign: QtyOrdered 3 or -3 both give -3.
                     oInventoryRecord.IncreaseData.StoredValueAmount = -Math.Abs(oDetailRecord.QtyOrdered)

@@ -25,7 +25,7 @@ Public Class CRuleStoreHeaderFormula
 
         Dim oRuleStoredValHistoryTbl As New VIPCardLibrary.Sales.Order.CRuleStoredValHistoryTbl(Me.App, Me.MemberRecord, oSalesOrderHeaderRecord)
         ' The rule history record is created empty; SetStoredRule fills it from the chosen rule.
-        Me.m_RuleStoreValueRecord = oRuleStoredValHistoryTbl.NewRecord(CType(1, lbDataAccessHelper.lbnDataAccess.lbeRecordState))
+        Me.m_RuleStoreValueRecord = oRuleStoredValHistoryTbl.NewRecord(lbDataAccessHelper.lbnDataAccess.lbeRecordState.NewAdd)
 
 
     End Sub

@@ -251,7 +251,7 @@ Public Class CStoreCountHeaderFormula
             End If
             For i = 0 To Items.Rows.UBound
                 Dim dtlRecord As VIPCardLibrary.Sales.Order.CSalesOrderDetailTbl.CSalesOrderDetailRecord = Items.Rows(i)
-                Dim inventoryRecord As VIPCardLibrary.Sales.CMemberProductInventoryTbl.CMemberProductInventoryRecord = Me.MemberProductInventoryTbl.NewRecord(CType(0, lbDataAccessHelper.lbnDataAccess.lbeRecordState))
+                Dim inventoryRecord As VIPCardLibrary.Sales.CMemberProductInventoryTbl.CMemberProductInventoryRecord = Me.MemberProductInventoryTbl.NewRecord(lbDataAccessHelper.lbnDataAccess.lbeRecordState.EmptyRecord)
                 With inventoryRecord
                     .ProductID = dtlRecord.ProductID
                     ' If the member already has stock for the product, the ordered quantity is

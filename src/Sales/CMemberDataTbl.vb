@@ -77,22 +77,22 @@ Public Class CMemberDataTbl
             "ConsumedCount=ConsumedCount+@ConsumedCount," & _
             "ConsumedAmount=ConsumedAmount+@ConsumedAmount"
         With oParam
-            .AddParam("StoredValueAmount", oData.GetStoredValueAmount(), CType(8, MyDataTEnum))
-            .AddParam("StoredScoreQty", oData.StoredScoreQty, CType(8, MyDataTEnum))
-            .AddParam("StoredSysScoreQty", oData.StoredSysScoreQty, CType(8, MyDataTEnum))
-            .AddParam("AccTotalAmount", oData.AccTotalAmount, CType(8, MyDataTEnum))
-            .AddParam("AccTotalScoreQty", oData.AccTotalScoreQty, CType(8, MyDataTEnum))
-            .AddParam("AccTotalSysScoreQty", oData.AccTotalSysScoreQty, CType(8, MyDataTEnum))
-            .AddParam("ConsumedCount", oData.ConsumedCount, CType(6, MyDataTEnum))
-            .AddParam("ConsumedAmount", oData.ConsumedAmount, CType(8, MyDataTEnum))
+            .AddParam("StoredValueAmount", oData.GetStoredValueAmount(), MyDataTEnum.Real)
+            .AddParam("StoredScoreQty", oData.StoredScoreQty, MyDataTEnum.Real)
+            .AddParam("StoredSysScoreQty", oData.StoredSysScoreQty, MyDataTEnum.Real)
+            .AddParam("AccTotalAmount", oData.AccTotalAmount, MyDataTEnum.Real)
+            .AddParam("AccTotalScoreQty", oData.AccTotalScoreQty, MyDataTEnum.Real)
+            .AddParam("AccTotalSysScoreQty", oData.AccTotalSysScoreQty, MyDataTEnum.Real)
+            .AddParam("ConsumedCount", oData.ConsumedCount, MyDataTEnum.Int)
+            .AddParam("ConsumedAmount", oData.ConsumedAmount, MyDataTEnum.Real)
             If oData.LastConsumedDate > CFormat.MinValidedDate Then
                 sSql &= ",LastConsumedDate=@LastConsumedDate"
-                .AddParam("LastConsumedDate", oData.LastConsumedDate, CType(10, MyDataTEnum))
+                .AddParam("LastConsumedDate", oData.LastConsumedDate, MyDataTEnum.DateTime)
             End If
             sSql &= " where RegisterID=@RegisterID and MemberID=@MemberID and ShopOwnerUserID=@ShopOwnerUserID"
-            .AddParam("RegisterID", oApp.RegisterID, CType(6, MyDataTEnum))
-            .AddParam("MemberID", nMemberID, CType(6, MyDataTEnum))
-            .AddParam("ShopOwnerUserID", nShopOwnerUserID, CType(6, MyDataTEnum))
+            .AddParam("RegisterID", oApp.RegisterID, MyDataTEnum.Int)
+            .AddParam("MemberID", nMemberID, MyDataTEnum.Int)
+            .AddParam("ShopOwnerUserID", nShopOwnerUserID, MyDataTEnum.Int)
         End With
         oApp.DB.NonQuery(sSql, CommandType.Text, oParam)
     End Sub

@@ -104,11 +104,11 @@ Public Class CMemberProductInventoryTbl
             Dim fTotal As Single = IIf(fQty > 0, fQty, 0)
             Dim oParam As New CProcParamList
             With oParam
-                .AddParam("Qty", fQty, CType(8, MyDataTEnum))
-                .AddParam("TotalQty", fTotal, CType(8, MyDataTEnum))
-                .AddParam("RegisterID", RegisterID, CType(6, MyDataTEnum))
-                .AddParam("MemberID", MemberID, CType(6, MyDataTEnum))
-                .AddParam("ProductID", ProductID, CType(6, MyDataTEnum))
+                .AddParam("Qty", fQty, MyDataTEnum.Real)
+                .AddParam("TotalQty", fTotal, MyDataTEnum.Real)
+                .AddParam("RegisterID", RegisterID, MyDataTEnum.Int)
+                .AddParam("MemberID", MemberID, MyDataTEnum.Int)
+                .AddParam("ProductID", ProductID, MyDataTEnum.Int)
             End With
             DB.NonQuery(DB.UpdateHead & Table.TableName & " set Quantity=Quantity+@Qty,TotalQty=TotalQty+@TotalQty" & _
                 " where RegisterID=@RegisterID and MemberID=@MemberID and ProductID=@ProductID", CommandType.Text, oParam)

@@ -26,8 +26,8 @@ Public Class CShopDataTbl
             With .AddNumericField("ShopID", "ShopID")
                 .IsPrimaryKey = True
             End With
-            .AddNumericField("StoredValueAmount", "店面=储值金额", CType(5, MyNumericDataType))
-            .AddNumericField("AccTotalAmount", "店面=累计储值", CType(5, MyNumericDataType)).ShowInGrid = False
+            .AddNumericField("StoredValueAmount", "店面=储值金额", MyNumericDataType.Money)
+            .AddNumericField("AccTotalAmount", "店面=累计储值", MyNumericDataType.Money).ShowInGrid = False
             .AddNumericField("StoredScoreQty", "店面=积分数量")
 
             .AddNumericField("AccTotalScoreQty", "累计=积分数量")
@@ -35,17 +35,17 @@ Public Class CShopDataTbl
             .AddNumericField("AccTotalSysScoreQty", "AccTotalSysScoreQty").ShowInGrid = False
 
             .AddNumericField("StoredMsgCount", "店面=短信数量")
-            .AddNumericField("AccStoredMsgCount", "累计=短信数量", CType(4, MyNumericDataType)).ShowInGrid = False
+            .AddNumericField("AccStoredMsgCount", "累计=短信数量", MyNumericDataType.Int64).ShowInGrid = False
 
             .AddNumericField("ConsumedCount", "ConsumedCount").ShowInGrid = False
-            .AddNumericField("ConsumedAmount", "ConsumedAmount", CType(5, MyNumericDataType)).ShowInGrid = False
+            .AddNumericField("ConsumedAmount", "ConsumedAmount", MyNumericDataType.Money).ShowInGrid = False
             .AddDateTimeField("LastConsumedDate", "LastConsumedDate").ShowInGrid = False
 
-            .AddNumericField("Spare1", "Spare1", CType(1, MyNumericDataType)).ShowInGrid = False
-            .AddNumericField("Spare2", "Spare2", CType(1, MyNumericDataType)).ShowInGrid = False
-            .AddNumericField("Spare3", "Spare3", CType(1, MyNumericDataType)).ShowInGrid = False
-            .AddNumericField("Spare4", "Spare4", CType(1, MyNumericDataType)).ShowInGrid = False
-            .AddNumericField("Spare5", "Spare5", CType(1, MyNumericDataType)).ShowInGrid = False
+            .AddNumericField("Spare1", "Spare1", MyNumericDataType.Byte).ShowInGrid = False
+            .AddNumericField("Spare2", "Spare2", MyNumericDataType.Byte).ShowInGrid = False
+            .AddNumericField("Spare3", "Spare3", MyNumericDataType.Byte).ShowInGrid = False
+            .AddNumericField("Spare4", "Spare4", MyNumericDataType.Byte).ShowInGrid = False
+            .AddNumericField("Spare5", "Spare5", MyNumericDataType.Byte).ShowInGrid = False
 
             ' ShopName is in the field list so SyncWithFields can copy it, and it is hidden from
             ' the grid.
@@ -323,7 +323,7 @@ Public Class CShopDataTbl
             End If
             ' Provider type 2 is refused with error 1001 in DB.Errors, and nothing is posted.
             Select Case DB.ProviderType
-                Case CType(2, lbeProviderType)
+                Case lbeProviderType.Firebird
                     DB.Errors.Add(1001, "Submit", "商家联盟不支持Firebird数据库！")
                     Exit Sub
             End Select
@@ -336,26 +336,26 @@ Public Class CShopDataTbl
             ' this shop, so App.CurrentUser.OpShopRecord must be set before this call.
             Dim ShopData As CShopTbl.CShopRecord = App.CurrentUser.OpShopRecord
             With oParam
-                .AddParam("RegisterID", RegisterID, CType(6, MyDataTEnum))
-                .AddParam("ShopID", ShopID, CType(6, MyDataTEnum))
+                .AddParam("RegisterID", RegisterID, MyDataTEnum.Int)
+                .AddParam("ShopID", ShopID, MyDataTEnum.Int)
 
-                .AddParam("StoredValueAmount", oShopIncreaseData.StoredValueAmount, CType(8, MyDataTEnum))
+                .AddParam("StoredValueAmount", oShopIncreaseData.StoredValueAmount, MyDataTEnum.Real)
 
-                .AddParam("StoredScoreQty", oShopIncreaseData.StoredScoreQty, CType(8, MyDataTEnum))
+                .AddParam("StoredScoreQty", oShopIncreaseData.StoredScoreQty, MyDataTEnum.Real)
 
-                .AddParam("ConsumedCount", oShopIncreaseData.ConsumedCount, CType(6, MyDataTEnum))
-                .AddParam("ConsumedAmount", oShopIncreaseData.ConsumedAmount, CType(8, MyDataTEnum))
-                .AddParam("LastConsumedDate", oShopIncreaseData.LastConsumedDate, CType(10, MyDataTEnum))
+                .AddParam("ConsumedCount", oShopIncreaseData.ConsumedCount, MyDataTEnum.Int)
+                .AddParam("ConsumedAmount", oShopIncreaseData.ConsumedAmount, MyDataTEnum.Real)
+                .AddParam("LastConsumedDate", oShopIncreaseData.LastConsumedDate, MyDataTEnum.DateTime)
 
-                .AddParam("StoredMsgCount", oShopIncreaseData.StoredMsgCount, CType(6, MyDataTEnum))
+                .AddParam("StoredMsgCount", oShopIncreaseData.StoredMsgCount, MyDataTEnum.Int)
 
-                .AddParam("OpUserID", OpUserID, CType(6, MyDataTEnum))
-                .AddParam("OpShopID", App.OpShopID, CType(6, MyDataTEnum))
+                .AddParam("OpUserID", OpUserID, MyDataTEnum.Int)
+                .AddParam("OpShopID", App.OpShopID, MyDataTEnum.Int)
 
-                .AddParam("IsUndoOrder", oShopIncreaseData.IsUndoOrder, CType(4, MyDataTEnum))
-                .AddParam("CheckStoredValueAmount", ShopData.CheckStoredValueAmount, CType(4, MyDataTEnum))
-                .AddParam("CheckStoredScoreQty", ShopData.CheckStoredScoreQty, CType(4, MyDataTEnum))
-                .AddParam("CheckStoredMsgCount", ShopData.CheckStoredMsgCount, CType(4, MyDataTEnum))
+                .AddParam("IsUndoOrder", oShopIncreaseData.IsUndoOrder, MyDataTEnum.TinyInt)
+                .AddParam("CheckStoredValueAmount", ShopData.CheckStoredValueAmount, MyDataTEnum.TinyInt)
+                .AddParam("CheckStoredScoreQty", ShopData.CheckStoredScoreQty, MyDataTEnum.TinyInt)
+                .AddParam("CheckStoredMsgCount", ShopData.CheckStoredMsgCount, MyDataTEnum.TinyInt)
             End With
 
             DB.ExecProcEx("lbsIncreaseShopData", oParam)

@@ -172,7 +172,7 @@ Namespace Sales.Order
                 pFormatSpecialFields()
             End With
 
-            Me.m_CurRecord = Me.NewRecord(CType(4, lbeRecordState))
+            Me.m_CurRecord = Me.NewRecord(lbeRecordState.ReadOnly)
         End Sub
         Private Sub pFormatSpecialFields()
             With Me.Fields
@@ -238,7 +238,7 @@ Namespace Sales.Order
         Public Overridable Function CreateSalesOrder(ByVal oMemberRecord As CMemberTbl.CMemberRecord) As CSalesOrderHeaderRecord
             ' Only MemberID is copied from the member. Every other value keeps the record's
             ' defaults until it is generated on save.
-            Dim oSaleRecord As CSalesOrderHeaderRecord = Me.NewRecord(CType(1, lbeRecordState))
+            Dim oSaleRecord As CSalesOrderHeaderRecord = Me.NewRecord(lbeRecordState.NewAdd)
             oSaleRecord.MemberID = oMemberRecord.MemberID
             Return oSaleRecord
         End Function
