@@ -11,17 +11,17 @@ Public Class CSysTableTbl
         MyBase.New(oApp, "Sys_Table", False)
         Dim oField As TField
         With Fields
-            oField = CType(.AddNumericField("TableID", "TableID", MyNumericDataType.nftInteger, 0, 0), TField)
+            oField = .AddNumericField("TableID", "TableID", MyNumericDataType.nftInteger, 0, 0)
             oField.IsPrimaryKey = True
-            oField = CType(.AddNumericField("TableType", "TableType", MyNumericDataType.nftByte, 0, 0), TField)
+            oField = .AddNumericField("TableType", "TableType", MyNumericDataType.nftByte, 0, 0)
             oField = .AddTextField("TableName", "TableName", 50)
             oField = .AddTextField("TableNote", "TableNote", 70)
-            oField = CType(.AddNumericField("TableCreated", "TableCreated", MyNumericDataType.nftByte, 0, 0), TField)
-            oField = CType(.AddNumericField("EditorColumns", "编辑器列数", MyNumericDataType.nftByte, 0, 0), TField)
-            oField = CType(.AddNumericField("DefaultEditorHeight", "编辑器高度", MyNumericDataType.nftShort, 0, 0), TField)
-            oField = CType(.AddNumericField("EditorRowSep", "编辑器行间距", MyNumericDataType.nftShort, 0, 0), TField)
-            oField = CType(.AddNumericField("EditorColumnSep", "编辑器列间距", MyNumericDataType.nftShort, 0, 0), TField)
-            oField = CType(.AddNumericField("EditorLabelWidth", "编辑器标题宽度", MyNumericDataType.nftInteger, 0, 0), TField)
+            oField = .AddNumericField("TableCreated", "TableCreated", MyNumericDataType.nftByte, 0, 0)
+            oField = .AddNumericField("EditorColumns", "编辑器列数", MyNumericDataType.nftByte, 0, 0)
+            oField = .AddNumericField("DefaultEditorHeight", "编辑器高度", MyNumericDataType.nftShort, 0, 0)
+            oField = .AddNumericField("EditorRowSep", "编辑器行间距", MyNumericDataType.nftShort, 0, 0)
+            oField = .AddNumericField("EditorColumnSep", "编辑器列间距", MyNumericDataType.nftShort, 0, 0)
+            oField = .AddNumericField("EditorLabelWidth", "编辑器标题宽度", MyNumericDataType.nftInteger, 0, 0)
         End With
 
         ' The current record must exist before the child field table is built, because that table
