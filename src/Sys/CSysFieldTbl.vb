@@ -57,10 +57,10 @@ Public Class CSysFieldTbl
             ' FieldType is the third primary-key column, so the key is TableID, FieldID and
             ' FieldType together, not FieldID alone.
             Field_FieldType.IsPrimaryKey = True
-            Field_FieldType.ComboBoxFillItems.Add(8, "数字")
-            Field_FieldType.ComboBoxFillItems.Add(10, "日期")
-            Field_FieldType.ComboBoxFillItems.Add(3, "字符")
-            Field_FieldType.ComboBoxFillItems.Add(14, "图片")
+            Field_FieldType.ComboBoxFillItems.Add(CInt(MyDataTEnum.Real), "数字")
+            Field_FieldType.ComboBoxFillItems.Add(CInt(MyDataTEnum.DateTime), "日期")
+            Field_FieldType.ComboBoxFillItems.Add(CInt(MyDataTEnum.tString), "字符")
+            Field_FieldType.ComboBoxFillItems.Add(CInt(MyDataTEnum.Image), "图片")
 
             Field_TextBoxText = .AddTextField("FieldText", "字段名称 ", 100)
             Field_TextBoxText = .AddNumericField("FieldPosition", "FieldPosition", lbnDataAccess.MyNumericDataType.tInteger)
