@@ -112,20 +112,25 @@ Namespace Formulas
                         Me.OnCalcEmpolyeeMention()
                     Else
                         '不提成
-                        m_EmployeeStoreValMentionFactor = Nothing
-                        Me.SalesOrderHeaderRecord.MentionMoney = 0
-                        Me.WorkerStoredValHistoryTbl.Rows.Clear()
+                        Me.pClearMention()
                     End If
 
                 Else
                     '没有设置销售员
-                    m_EmployeeStoreValMentionFactor = Nothing
-                    Me.SalesOrderHeaderRecord.MentionMoney = 0
-                    Me.WorkerStoredValHistoryTbl.Rows.Clear()
+                    Me.pClearMention()
                 End If
 
             End If
 
+        End Sub
+
+        ''' <summary>
+        ''' Clears the factor, the header's commission and the worker history.
+        ''' </summary>
+        Private Sub pClearMention()
+            m_EmployeeStoreValMentionFactor = Nothing
+            Me.SalesOrderHeaderRecord.MentionMoney = 0
+            Me.WorkerStoredValHistoryTbl.Rows.Clear()
         End Sub
 
         Protected Overrides Sub OnCalcEmpolyeeMention()
@@ -138,9 +143,7 @@ Namespace Formulas
                 ' With no matching tier, the factor, the header's MentionMoney and the worker
                 ' history are cleared.
                 If MentionFactor Is Nothing Then
-                    m_EmployeeStoreValMentionFactor = Nothing
-                    Me.SalesOrderHeaderRecord.MentionMoney = 0
-                    Me.WorkerStoredValHistoryTbl.Rows.Clear()
+                    Me.pClearMention()
                     Exit Sub
                 End If
 
