@@ -583,11 +583,7 @@ Namespace Sales.Order
                     oFields.Item("YearID").Value = Me.YearID
                     oFields.Item("MonthID").Value = Me.MonthID
                     oFields.Item("OrderNumber").Value = Me.OrderNumber
-                    If Me.StoredOrderType <> lbeSalesOrderType.Unknown Then
-                        oFields.Item("OrderType").Value = Me.StoredOrderType
-                    Else
-                        oFields.Item("OrderType").Value = Me.OrderType
-                    End If
+                    oFields.Item("OrderType").Value = Me.pRowOrderType()
                     oFields.Item("ShopID").Value = Me.ShopID
 
                     oFields.Item("ShopOwnerUserID").Value = Me.ShopOwnerUserID
@@ -860,10 +856,13 @@ Namespace Sales.Order
             End Function
             Public Function GetNote() As String
                 ' The note is the order type's display text, a colon, and the order number.
-                If Me.StoredOrderType <> lbeSalesOrderType.Unknown Then
-                    Return Me.App.ObjectManager.EnumComboItems.OrderTypeItems.GetValue(Me.StoredOrderType) & ":" & Me.OrderNumber
-                End If
-                Return Me.App.ObjectManager.EnumComboItems.OrderTypeItems.GetValue(Me.OrderType) & ":" & Me.OrderNumber
+                Return Me.App.ObjectManager.EnumComboItems.OrderTypeItems.GetValue(Me.pRowOrderType()) & ":" & Me.OrderNumber
+            End Function
+            ''' <summary>
+            ''' The type stored on the row; the table's type while the row has none yet.
+            ''' </summary>
+            Private Function pRowOrderType() As lbeSalesOrderType
+                Return If(Me.StoredOrderType <> lbeSalesOrderType.Unknown, Me.StoredOrderType, Me.OrderType)
             End Function
 
             Public Overrides Function PutToRecycle() As Boolean
