@@ -142,11 +142,7 @@ Public Class CProductTbl
         Dim nUniConst As New TVIPCardUniqueConstraint(Me, "ProductCode")
         UniqueConstraints.AddObject(nUniConst)
 
-        If eProductType = lbeProductType.ProductSet Then
-            m_CurRecord = New CProductSetRecord(Me)
-        Else
-            m_CurRecord = New CProductRecord(Me)
-        End If
+        m_CurRecord = OnNewRecord()
         m_ProductExpandTbl = Nothing
 
         ' The expand table exists only when not enquiry-only and the system table reports an
