@@ -31,7 +31,7 @@ Public Class CProductInvEnquiryForAdjust
         ' Each insert goes straight after ProductName, so the final order is reversed:
         ' ProductName, OpUserID, ShopID, Quantity.
         oProductTbl.Fields.InsertAfter("ProductName", _
-                                      "Quantity", "库存数量", lbDataAccessHelper.lbnDataAccess.MyDataCategory.lbgDatetime, CType(3, lbDataAccessHelper.lbnDataAccess.lbeFieldCategory))
+                                      "Quantity", "库存数量", lbDataAccessHelper.lbnDataAccess.MyDataCategory.NumericData, CType(3, lbDataAccessHelper.lbnDataAccess.lbeFieldCategory))
         oProductTbl.Fields.InsertAfter("ProductName", _
                                        "ShopID", "店铺", lbDataAccessHelper.lbnDataAccess.MyDataCategory.lbgString, CType(3, lbDataAccessHelper.lbnDataAccess.lbeFieldCategory))
         oProductTbl.Fields.InsertAfter("ProductName", _

@@ -239,8 +239,12 @@ Public Class ProductsTests
         Assert.Equal(10.0, CDbl(dtQty.Rows.Cast(Of DataRow)().Single()("Quantity")))
 
         ' For adjusting: every goods product of the shop, with or without a stock row.
-        Dim dtAdj As DataTable = New CProductInvEnquiryForAdjust(New CProductWithCategoryView(oApp), oApp.OpShopID).GetDataTable()
+        Dim oAdjView As New CProductWithCategoryView(oApp)
+        Dim dtAdj As DataTable = New CProductInvEnquiryForAdjust(oAdjView, oApp.OpShopID).GetDataTable()
         Assert.Equal("A01,B01,D01", Codes(dtAdj))
+        ' The stock quantity reads back into its field as a number.
+        oAdjView.Fields.GetValuesFromDataRow(dtAdj.Select("ProductCode='B01'")(0))
+        Assert.Equal(10D, oAdjView.Fields("Quantity").Value)
         Dim oView As New CProductWithCategoryView(oApp)
         oView.LoadFromTable()
         Assert.Equal(4, oView.Rows.Count)
