@@ -69,11 +69,12 @@ Namespace Products
             End Sub
 
             ''' <summary>
-            ''' Loads the history row for the given product.
+            ''' Loads the history row for the given product and start date (together the key).
             ''' </summary>
-            Public Sub New(ByVal oTable As TTableBase, ByVal nProductID As Integer)
+            Public Sub New(ByVal oTable As TTableBase, ByVal nProductID As Integer, ByVal dStartDate As Date)
                 MyBase.New(oTable)
                 Me.ProductID = nProductID
+                Me.StartDate = dStartDate
                 Me.GetDetail()
                 ' Set again after GetDetail, so the record carries nProductID whatever GetDetail
                 ' loads or resets.

@@ -280,6 +280,7 @@ Public Class ProductsTests
         oHist.ProductID = oA.ProductID : oHist.StartDate = #2024-01-01# : oHist.EndDate = #2024-06-30# : oHist.SalePrice = 28
         Assert.True(oHist.SubmitExtend(False))
         Assert.Equal(28.0, CDbl(Scalar(oApp, "select SalePrice from Prod_ProductSalePriceHistory where ProductID=" & oA.ProductID & " and StartDate='2024-01-01 00:00:00'")))
+        Assert.Equal(28.0, New CProductSalePriceHistoryTbl.CProductSalePriceHistoryRecord(oHist.Table, oA.ProductID, #2024-01-01#).SalePrice)
 
         ' Commissions of A: read per product, once, through the dictionary.
         Dim oMentionTbl As New CProductMentionTbl(oApp, oA)
