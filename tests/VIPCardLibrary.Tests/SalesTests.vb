@@ -355,6 +355,8 @@ Public Class SalesTests
         Assert.Equal(oUndone.OrderID, CLng(oEnq.GetDataTable().Rows(0)("OrderID")))
         ' The member's page lists every order that moved points, the undone one too.
         AssertRows(3, New CAllSalesOrderEnquiry(New CSalesOrderHeaderTbl(oApp, False, lbeSalesOrderType.Unknown), oMember))
+        ' Without a member it lists the register's live orders: the sale and the count top-up.
+        AssertRows(2, New CAllSalesOrderEnquiry(New CSalesOrderHeaderTbl(oApp, False, lbeSalesOrderType.Unknown), Nothing))
         AssertRows(2, New CSalesProductEnquiry(fnSales()))
         AssertRows(2, New CSalesOrderDetailEnq_Mention(oSale.OrderDetailTbl, oSale.OrderID))
         AssertRows(1, New CProdSalesOrderDetailEnquiry(fnSales(), CProdSalesOrderDetailEnquiry.lbeEnquiryType.消售明细, oB))

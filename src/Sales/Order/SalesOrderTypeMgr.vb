@@ -61,8 +61,7 @@ Namespace Sales.Order
       oSalesOrderHeaderTbl.Fields("TotalAmountDiscount").ShowInGrid = False
       oSalesOrderHeaderTbl.Fields("TotalAmount").ShowInGrid = False
 
-      ' With no member the where segment stays empty and no member, register or points filter is
-      ' applied.
+      ' With no member the table's own selection (register, shops, not deleted) applies instead.
       If Not oMemberRecord Is Nothing Then m_GetSelectAll_WhereSql = _
 "a.RegisterID=" & App.RegisterID & " and a.StoredScoreQty<>0 and a.MemberID = " & oMemberRecord.MemberID
 
@@ -106,6 +105,7 @@ Namespace Sales.Order
     End Function
     Protected Overrides Function OnGetWhereSegment() As String
       Me.MainTable.TableAlias = "a"
+      If m_MemberRecord Is Nothing Then Return Me.MainTable.GetWhereSegment_SelectAll()
       Return m_GetSelectAll_WhereSql
     End Function
 
