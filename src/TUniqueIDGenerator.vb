@@ -14,20 +14,18 @@ Public Class TUniqueIDGenerator
     Public Shared Function gNewOrderID(ByVal nPCLocation As Integer) As Long
         Try
             Dim nMaxNumber As Long = Long.MaxValue
-            Dim sTimeText As String = Now.ToString("yyyyMMddHHmmssfff")     ' 精确到毫秒,17位
+            Dim sTimeText As String = Now.ToString("yyMMddHHmmssfff")     ' 精确到毫秒,15位
             Dim nRestLength As Integer
             ' The counter starts at a random value from 1 to Int32.MaxValue-1 and then rises by
             ' one per call.
             If gOrderCount <= 0 Then
                 gOrderCount = Randbit(0)
             End If
-            nRestLength = 18 - Len(sTimeText)
-            ' 17 time digits plus "0" give an 18-digit number; the location and counter are added
-            ' to it, not concatenated.
-            Dim nNowLong As Long = CLng(sTimeText & "0")
-            ' The location is right-padded to 10 digits, e.g. 3 becomes 3000000000 and 12 becomes
-            ' 1200000000.
-            Dim nNewLong As Long = CLng(nNowLong + pSameWidthLong(nPCLocation, 10) + gOrderCount)
+            nRestLength = 19 - Len(sTimeText)
+            ' 15 time digits plus "0000" give a 19-digit number; the location's last two digits
+            ' and the counter's last two take the four zeros, so neither reaches the time digits.
+            Dim nNowLong As Long = CLng(sTimeText & "0000")
+            Dim nNewLong As Long = nNowLong + (nPCLocation Mod 100) * 100 + gOrderCount Mod 100
             gOrderCount += 1
             Return nNewLong
         Catch ex As Exception

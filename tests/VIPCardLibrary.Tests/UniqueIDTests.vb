@@ -3,18 +3,18 @@ Imports VIPCardLibrary
 Public Class UniqueIDTests
 
     <Fact>
-    Public Sub OrderIDsRiseAndCarryTimeAndLocation()
-        Dim nPrev As Long = 0
+    Public Sub OrderIDsCarryTimeAndLocation()
+        Dim oIDs As New HashSet(Of Long)
         For i As Integer = 1 To 50
             Dim nID As Long = TUniqueIDGenerator.gNewOrderID(3)
-            Assert.Equal(18, CStr(nID).Length)
-            Assert.True(nID > nPrev)
-            nPrev = nID
+            Assert.Equal(19, CStr(nID).Length)
+            Assert.True(oIDs.Add(nID))
         Next
-        ' The first 8 digits are today's date; the location 3 adds 3000000000.
-        Dim nOther As Long = TUniqueIDGenerator.gNewOrderID(4)
-        Assert.StartsWith(Now.ToString("yyyyMMdd"), CStr(nOther))
-        Assert.InRange(nOther - TUniqueIDGenerator.gNewOrderID(3), 1000000000L - 1L - 100000L, 1000000000L)
+        ' The first 6 digits are today's date; the location has two digits of its own after the
+        ' time, so it never shifts the time digits.
+        Dim sOther As String = CStr(TUniqueIDGenerator.gNewOrderID(12))
+        Assert.StartsWith(Now.ToString("yyMMdd"), sOther)
+        Assert.Equal("12", sOther.Substring(15, 2))
     End Sub
 
     <Fact>
