@@ -118,10 +118,7 @@ Public Class CShopDataTbl
     Public Class CShopDataRecord
         Inherits TVIPCardRecord
         Public ShopID As Integer = 0
-        ''' <summary>
-        ''' Single holds about seven significant digits, so very large amounts lose their cents.
-        ''' </summary>
-        Public StoredValueAmount As Single = 0
+        Public StoredValueAmount As Double = 0
         Public AccTotalAmount As Single = 0
 
         Public StoredScoreQty As Integer = 0

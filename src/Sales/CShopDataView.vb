@@ -72,7 +72,7 @@ Public Class CShopDataView
         Public ShopName As String = ""
         Public ShopOwnerUserID As Integer = 0
         Public State As lbeState = lbeState.Enabled
-        Public StoredValueAmount As Single = 0
+        Public StoredValueAmount As Double = 0
         Public StoredScoreQty As Integer = 0
         Public StoredMsgCount As Integer = 0
         Public ContactPerson As String = ""

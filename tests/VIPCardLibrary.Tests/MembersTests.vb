@@ -242,7 +242,7 @@ Public Class MembersTests
         oShop.UpdateCoreData()
         oShop.SubStoredMsgCount(-3)
         oShop = MbrShopData(oApp, 2)
-        Assert.Equal({300.0F, 40.0F, 7.0F, 1.0F, 25.0F}, {oShop.StoredValueAmount, CSng(oShop.StoredScoreQty), CSng(oShop.StoredMsgCount), CSng(oShop.ConsumedCount), oShop.ConsumedAmount})
+        Assert.Equal({300.0F, 40.0F, 7.0F, 1.0F, 25.0F}, {CSng(oShop.StoredValueAmount), CSng(oShop.StoredScoreQty), CSng(oShop.StoredMsgCount), CSng(oShop.ConsumedCount), oShop.ConsumedAmount})
 
         ' a history entry adds to the shop's balance; recycling it takes it off again
         Dim oHis As CShopStoredValHistoryTbl.CShopStoredValHistoryRecord = New CShopStoredValHistoryTbl(oApp, False).NewRecord(lbeRecordState.NewAdd)
@@ -271,6 +271,12 @@ Public Class MembersTests
         Assert.True(CType(oHisTbl.Rows(0), CShopStoredValHistoryTbl.CShopStoredValHistoryRecord).PutToRecycle())
         Assert.Equal(300.0F, MbrShopData(oApp, 2).StoredValueAmount)
         Assert.Equal(0, New CShopTotalEnquiy(New CShopStoredValHistoryView(oApp, Enums.lbeShopDataType.StoredValue), CShopTotalEnquiy.lbeGroupByOption.ByShop).GetDataTable().Rows.Count)
+
+        ' A balance of ten million with cents reads back whole.
+        oShop.StoreStoredValue(10000000) : oShop.StoreStoredValue(0.5)
+        Assert.Equal(10000300.5, MbrShopData(oApp, 2).StoredValueAmount)
+        oView.LoadFromTable()
+        Assert.Equal(10000300.5, MbrRows(Of CShopDataView.CShopDataViewRecord)(oView).Single(Function(r) r.ShopID = 2).StoredValueAmount)
     End Sub
 
     <Fact>
