@@ -629,6 +629,7 @@ Namespace HumanResources
 
             oNewUser.State = lbeState.Enabled
             oNewUser.OpShopID = 1
+            oNewUser.GroupID = 1
             If Not oNewUser.GetDetail Then
                 oNewUser.SubmitExtend(True)
             End If
