@@ -33,14 +33,6 @@ Public Class TUniqueIDGenerator
             Return -1
         End Try
     End Function
-    Private Shared Function pSameWidthLong(ByVal nNumber As Integer, ByVal nWidth As Byte) As Long
-        Dim nRestLength As Integer = Len(CStr(nNumber))
-        Dim sResult As String = ""
-        For i As Integer = 1 To nWidth - nRestLength
-            sResult &= "0"
-        Next
-        Return CLng(CStr(nNumber) & sResult)
-    End Function
     '取得一台电脑的唯一识别码：
     Public Shared Function gGetCpuID() As String
         ' Only a non-empty ID is cached, so a failed lookup is retried on the next call.
